@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class frm_Preview
+Partial Class Print
     Inherits System.Windows.Forms.Form
 
     'フォームがコンポーネントの一覧をクリーンアップするために dispose をオーバーライドします。
@@ -20,13 +20,41 @@ Partial Class frm_Preview
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.SaveFileDialog1 = New System.Windows.Forms.SaveFileDialog()
+        Me.TabControl1 = New System.Windows.Forms.TabControl()
+        Me.Button1 = New System.Windows.Forms.Button()
         Me.SuspendLayout()
+        '
+        'SaveFileDialog1
+        '
+        Me.SaveFileDialog1.DefaultExt = "xlsx"
+        Me.SaveFileDialog1.Filter = "Excel ブック (*.xlsx)|*.xlsx"
+        '
+        'TabControl1
+        '
+        Me.TabControl1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TabControl1.Location = New System.Drawing.Point(0, 30)
+        Me.TabControl1.Name = "TabControl1"
+        Me.TabControl1.SelectedIndex = 0
+        Me.TabControl1.Size = New System.Drawing.Size(736, 368)
+        Me.TabControl1.TabIndex = 1
+        '
+        'Button1
+        '
+        Me.Button1.Dock = System.Windows.Forms.DockStyle.Top
+        Me.Button1.Location = New System.Drawing.Point(0, 0)
+        Me.Button1.Name = "Button1"
+        Me.Button1.Size = New System.Drawing.Size(736, 30)
+        Me.Button1.TabIndex = 0
+        Me.Button1.Text = "保存"
+        Me.Button1.UseVisualStyleBackColor = True
         '
         'frmPreview
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(736, 398)
+        Me.Controls.Add(Me.TabControl1)
+        Me.Controls.Add(Me.Button1)
         Me.Name = "frmPreview"
         Me.Text = "プレビュー"
         Me.WindowState = System.Windows.Forms.FormWindowState.Maximized
@@ -34,4 +62,6 @@ Partial Class frm_Preview
 
     End Sub
     Friend WithEvents SaveFileDialog1 As SaveFileDialog
+    Friend WithEvents TabControl1 As TabControl
+    Friend WithEvents Button1 As Button
 End Class

@@ -1,0 +1,73 @@
+Imports System.IO
+Imports System.Reflection
+Imports JalviTor.PC.Syoukan.Syoukan
+
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' What the tests share: a fresh database beside the program, opened as Main opens it, and a
+''' person at the screen who answers the message boxes.
+''' </summary>
+Public Module TestSupport
+
+    ''' <summary>The program folder (My.Application.Info.DirectoryPath in the program).</summary>
+    Public ReadOnly Property ProgramFolder As String
+        Get
+            Return JalviTor.PC.Syoukan.Syoukan.My.MyProject.Application.Info.DirectoryPath
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Copies the built template to Medic_ins.mdb, runs the scheme's Init (Init keeps the first
+    ''' scheme of a process, so the tests forget it first) and connects as Main does, then runs
+    ''' each SQL statement given.
+    ''' </summary>
+    Public Sub OpenFreshDatabase(kubun As JigyoInfo.Enum_JigyoKubun, ParamArray sql() As String)
+        If gbSess IsNot Nothing Then lofncDisConnect()
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Medic_ins_NEW.mdb"), Path.Combine(ProgramFolder, "Medic_ins.mdb"), True)
+        GetType(JigyoInfo).GetField("_Instance", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+        JigyoInfo.Init(kubun)
+        lofncConnectDB()
+        For Each s In sql
+            gbSess.Execute(s)
+        Next
+    End Sub
+
+    ''' <summary>Reads one field of the first row with the program's own connection.</summary>
+    Public Function Scalar(sql As String, field As String) As Object
+        Dim rs = gbSess.OpenRecordset(sql)
+        Dim v As Object = If(rs.EOF, Nothing, rs.Fields(field).Value)
+        rs.Close()
+        Return v
+    End Function
+
+    ''' <summary>
+    ''' Runs an action while a timer answers each message box it shows with the next of the
+    ''' given button texts ("OK", "Yes", "No", "Cancel"; OK once they run out), and returns the
+    ''' texts of the boxes in order.
+    ''' </summary>
+    Public Function Answering(action As Action, ParamArray buttons() As String) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim queue As New Queue(Of String)(buttons)
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If f.GetType().Name <> "MessageBoxForm" OrElse Not f.Visible Then Continue For
+                                   seen.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                                   Dim answer = If(queue.Count > 0, queue.Dequeue(), "OK")
+                                   For Each c As Control In f.Controls
+                                       If TypeOf c Is Button AndAlso c.Text = answer Then CType(c, Button).PerformClick() : Exit For
+                                   Next
+                                   Exit For
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Return seen
+    End Function
+End Module

@@ -116,6 +116,8 @@ Partial Friend Class Frm_Entry
     ''' </summary>
     Private Function lofncEnableChange(ByRef wkFlg As Boolean, ByRef wkColor As String) As Boolean
         lofncEnableChange = False
+        ' Mono's FromOle knows no system colours (&H800000nn): the two passed here become RGB.
+        wkColor = System.Drawing.ColorTranslator.ToWin32(If(wkColor = &H80000005, System.Drawing.SystemColors.Window, System.Drawing.SystemColors.Control))
 
         '使用不能の項目を表示
         Txt_Request.ReadOnly = True

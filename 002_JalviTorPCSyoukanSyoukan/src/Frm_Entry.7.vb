@@ -163,6 +163,8 @@ Partial Friend Class Frm_Entry
 	Private Function lofncKeyLock(ByRef wkFlg As Boolean, ByRef wkColor As String) As Boolean
 		Dim Ret As Boolean
 		Ret = False
+		' Mono's FromOle knows no system colours (&H800000nn): the two passed here become RGB.
+		wkColor = System.Drawing.ColorTranslator.ToWin32(If(wkColor = &H80000005, System.Drawing.SystemColors.Window, System.Drawing.SystemColors.Control))
 		'KeyLock
 		'  wkFlg True:KeyLock ON  False:KeyLock OFF
 		Txt_City.ReadOnly = wkFlg

@@ -272,10 +272,9 @@ RET_ERR:
 		Txt_Year.Text = ""
 		Txt_Month.Text = ""
 		
-		' -2147483643 is the OLE system color for the window background, which restores the normal
-		' look.
-		Txt_Year.BackColor = System.Drawing.ColorTranslator.FromOle(-2147483643)
-		Txt_Month.BackColor = System.Drawing.ColorTranslator.FromOle(-2147483643)
+		' The system window background colour restores the normal look.
+		Txt_Year.BackColor = System.Drawing.SystemColors.Window
+		Txt_Month.BackColor = System.Drawing.SystemColors.Window
 		
 		' The saved billing month, if there is one, overwrites the blank fields and the first era
 		' selected above.

@@ -55,19 +55,18 @@ Friend Class Frm_Est
             Case "1", "3", "4", ""
                 Txt_No_Pref.ReadOnly = False
                 Txt_No_Pref.Enabled = True
-                ' &H80000005 and &H8000000F are the OLE system window and control-face colours,
-                ' marking boxes as open or locked.
-                Txt_No_Pref.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+                ' The system window and control-face colours mark boxes as open or locked.
+                Txt_No_Pref.BackColor = System.Drawing.SystemColors.Window
                 Txt_No_Mark.ReadOnly = False
                 Txt_No_Mark.Enabled = True
-                Txt_No_Mark.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+                Txt_No_Mark.BackColor = System.Drawing.SystemColors.Window
                 Txt_No.ReadOnly = False
                 Txt_No.Enabled = True
-                Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+                Txt_No.BackColor = System.Drawing.SystemColors.Window
                 Txt_No_Eda.Text = ""
                 Txt_No_Eda.ReadOnly = True
                 Txt_No_Eda.Enabled = False
-                Txt_No_Eda.BackColor = System.Drawing.ColorTranslator.FromOle(&H8000000F)
+                Txt_No_Eda.BackColor = System.Drawing.SystemColors.Control
                 ' Set last so the prefilled prefecture stays after the boxes are unlocked.
                 Txt_No_Pref.Text = "46"
 
@@ -77,17 +76,17 @@ Friend Class Frm_Est
                 Txt_No_Pref.Text = ""
                 Txt_No_Pref.ReadOnly = True
                 Txt_No_Pref.Enabled = False
-                Txt_No_Pref.BackColor = System.Drawing.ColorTranslator.FromOle(&H8000000F)
+                Txt_No_Pref.BackColor = System.Drawing.SystemColors.Control
                 Txt_No_Mark.Text = ""
                 Txt_No_Mark.ReadOnly = True
                 Txt_No_Mark.Enabled = False
-                Txt_No_Mark.BackColor = System.Drawing.ColorTranslator.FromOle(&H8000000F)
+                Txt_No_Mark.BackColor = System.Drawing.SystemColors.Control
                 Txt_No.ReadOnly = False
                 Txt_No.Enabled = True
-                Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+                Txt_No.BackColor = System.Drawing.SystemColors.Window
                 Txt_No_Eda.ReadOnly = False
                 Txt_No_Eda.Enabled = True
-                Txt_No_Eda.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+                Txt_No_Eda.BackColor = System.Drawing.SystemColors.Window
 
         End Select
 
@@ -1222,7 +1221,7 @@ ErrHandle:
         Lbl_Tooltip3.Text = ""
 
         ' Clears any error colour left on the name from an earlier check.
-        Txt_Name.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+        Txt_Name.BackColor = System.Drawing.SystemColors.Window
         Cmd_Reg.Enabled = True
 
         wkRet = ""
@@ -1300,17 +1299,17 @@ ErrHandle:
                 ' prefilled, matching the first branch of Cbo_Type_SelectedIndexChanged.
                 Txt_No_Pref.ReadOnly = False
                 Txt_No_Pref.Enabled = True
-                Txt_No_Pref.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+                Txt_No_Pref.BackColor = System.Drawing.SystemColors.Window
                 Txt_No_Mark.ReadOnly = False
                 Txt_No_Mark.Enabled = True
-                Txt_No_Mark.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+                Txt_No_Mark.BackColor = System.Drawing.SystemColors.Window
                 Txt_No.ReadOnly = False
                 Txt_No.Enabled = True
-                Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+                Txt_No.BackColor = System.Drawing.SystemColors.Window
                 Txt_No_Eda.Text = ""
                 Txt_No_Eda.ReadOnly = True
                 Txt_No_Eda.Enabled = False
-                Txt_No_Eda.BackColor = System.Drawing.ColorTranslator.FromOle(&H8000000F)
+                Txt_No_Eda.BackColor = System.Drawing.SystemColors.Control
                 Txt_No_Pref.Text = "46"
             End If
 

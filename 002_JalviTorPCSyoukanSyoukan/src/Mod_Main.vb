@@ -441,9 +441,8 @@ errhandle:
     '**  機能:エントリーフィールドの背景色を復帰する処理
     '**  機能:コントロール内の背景色をエントリーフィールド色に変更する
     Public Sub losubEntRepaint(ByRef obForm As Form, ByRef ctlTarget As Control)
-        ' &H80000005 is the OLE system color for window background, so the color follows the
-        ' Windows setting rather than a fixed white.
-        ctlTarget.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000005)
+        ' The system window background colour follows the Windows setting rather than a fixed white.
+        ctlTarget.BackColor = System.Drawing.SystemColors.Window
     End Sub
 
     '*******************************************************************************

@@ -621,11 +621,13 @@ DrvCsv_Change_Err:
         'ファイル名は事業所コード-保険者区分・保険者番号-保険者枝番号-請求年月
 
         '/* フォームコントロール配列用の変数（コントロール数用）に値を格納する*/
-        loCNT = Me.Controls.Count
+        ' VB6 の Controls はフレーム内も含んでいたので、Frame1 の分も数えて TabIndex で並べる
+        loCNT = Me.Controls.Count + Frame1.Controls.Count
         ' Indexes 0 to loCNT give one element more than the number of controls.
         ReDim loControlName(loCNT)
 
         losubControlmember(Me, loControlName)
+        losubControlmember(Frame1, loControlName)
 
         If (JigyoInfo.Instance.JigyoKubun = JigyoInfo.Enum_JigyoKubun.K03重度心障) Then
             Label1.Text = "(指定ファイル名)-C.csv が提出用のファイルです。"

@@ -27,23 +27,7 @@ Public Class FileCheckTests
 
     ' Presses the check button, chooses the folder in the folder dialog and answers the message boxes.
     Private Shared Function RunCheck(menu As Frm_Menu, folder As String) As List(Of String)
-        menu.FolderBrowserDialog1.SelectedPath = folder
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms
-                                   If f.GetType().Name <> "DialogForm" Then Continue For
-                                   For Each c As Control In f.Controls
-                                       If TypeOf c Is Button AndAlso c.Text = "OK" Then CType(c, Button).PerformClick()
-                                   Next
-                                   Exit For
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            Return Answering(Sub() menu.Cmd_fdChk.PerformClick())
-        Finally
-            t.Dispose()
-        End Try
+        Return WithDialogs(Sub() menu.Cmd_fdChk.PerformClick(), folder)
     End Function
 
     Private Shared Sub WriteCsv(folder As String, ParamArray lines() As String)

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports JalviTor.PC.Syoukan.Syoukan
 Imports Xunit
 Imports XLWorkbook = ClosedXML.Excel.XLWorkbook
@@ -36,22 +35,18 @@ Public Class ReportTests
         ' A person at the preview reads its tabs, saves through its button and dialog, and closes it.
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.Cast(Of Form).ToList()
-                                   If TypeOf f Is Print AndAlso tabs Is Nothing Then
-                                       tabs = CType(f.Controls("TabControl1"), TabControl).TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray()
-                                       CType(f.GetType().GetField("_SaveFileDialog1", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), SaveFileDialog).FileName = saved
-                                       f.BeginInvoke(Sub() CType(f.Controls("Button1"), Button).PerformClick())
-                                   ElseIf f.Text = "Save As" Then
-                                       Dim save = AllControls(f).OfType(Of Button).First(Function(b) b.Text = "Save")
-                                       f.BeginInvoke(Sub() save.PerformClick())
-                                   ElseIf TypeOf f Is Print AndAlso File.Exists(saved) Then
-                                       f.Close()
-                                   End If
-                               Next
+                               Dim f = Application.OpenForms.OfType(Of Print).FirstOrDefault()
+                               If f Is Nothing Then Return
+                               If tabs Is Nothing Then
+                                   tabs = CType(f.Controls("TabControl1"), TabControl).TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray()
+                                   f.BeginInvoke(Sub() CType(f.Controls("Button1"), Button).PerformClick())
+                               ElseIf File.Exists(saved) Then
+                                   f.Close()
+                               End If
                            End Sub
         t.Start()
-        menu.Cmd_Report.PerformClick()
-        t.Stop()
+        WithDialogs(Sub() menu.Cmd_Report.PerformClick(), saved)
+        t.Dispose()
         menu.Close()
 
         Assert.Equal({"一覧表", "一覧表 (2)", "総件数"}, tabs)
@@ -82,8 +77,4 @@ Public Class ReportTests
         menu.Close()
         Assert.Equal({"該当データがありません。"}, seen)
     End Sub
-
-    Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x)))
-    End Function
 End Class

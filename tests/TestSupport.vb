@@ -70,4 +70,33 @@ Public Module TestSupport
         End Try
         Return seen
     End Function
+
+    ' Answering, and also each file or folder dialog with the next path: typed as the file name, or
+    ' taken as the selected folder; its OK is clicked through BeginInvoke.
+    Public Function WithDialogs(action As Action, ParamArray paths() As String) As List(Of String)
+        Dim q As New Queue(Of String)(paths)
+        Dim t As New Timer With {.Interval = 50}
+        Dim nf = BindingFlags.NonPublic Or BindingFlags.Instance
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If f.GetType().Name <> "DialogForm" OrElse Not f.Visible OrElse q.Count = 0 Then Continue For
+                                   Dim d = f.GetType().GetField("owner", nf).GetValue(f), ok As Button
+                                   If TypeOf d Is FileDialog Then
+                                       CType(GetType(FileDialog).GetField("fileNameComboBox", nf).GetValue(d), ComboBox).Text = q.Dequeue()
+                                       ok = GetType(FileDialog).GetField("openSaveButton", nf).GetValue(d)
+                                   Else
+                                       CType(d, FolderBrowserDialog).SelectedPath = q.Dequeue()
+                                       ok = GetType(FolderBrowserDialog).GetField("okButton", nf).GetValue(d)
+                                   End If
+                                   f.BeginInvoke(Sub() ok.PerformClick())
+                                   Exit For
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            Return Answering(action)
+        Finally
+            t.Dispose()
+        End Try
+    End Function
 End Module

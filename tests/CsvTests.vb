@@ -29,7 +29,7 @@ Public Class CsvTests
     ' Three claims of 2024-08 (and one of 2024-07) stored, 実行 pressed in Frm_Csv with T_設定.path = dir,
     ' after the given SQL; returns the message boxes' texts. On 重度心障 the plain check copy is
     ' dir/4611234567-3-0607-確認用.CSV (UTF-8 under Mono, CRLF lines), on ひとり親 4611234567-2-0607-確認用.CSV.
-    Friend Shared Function WriteCsv(kubun As JigyoInfo.Enum_JigyoKubun, dir$, ParamArray sql() As String) As List(Of String)
+    Private Shared Function WriteCsv(kubun As JigyoInfo.Enum_JigyoKubun, dir$, ParamArray sql() As String) As List(Of String)
         OpenFreshDatabase(kubun, Claims.Concat({$"UPDATE T_設定 SET path = '{dir}'"}).Concat(sql).ToArray())
         Dim f As New Frm_Csv
         Try

@@ -17,15 +17,15 @@ Public Class EntryTests
         If f.ActiveControl Is c Then f.SelectNextControl(c, True, True, True, True)
     End Sub
 
-    ' A new menu's entry screen (the default instance, which Frm_SubEntry fills) with city 6 from the list, the recipient and 令和6年7月 keyed.
-    Private Shared Function OpenEntry(recipient As String) As Frm_Entry
+    ' A new menu's entry screen (the default instance, which Frm_SubEntry fills) with a city clicked in the list (item 0 is 6), the recipient and 令和6年7月 keyed.
+    Private Shared Function OpenEntry(recipient As String, Optional city As Integer = 0) As Frm_Entry
         With JalviTor.PC.Syoukan.Syoukan.My.MyProject.Forms
             .Frm_Entry = Nothing
             OpenEntry = .Frm_Entry
         End With
         Dim f = OpenEntry
         f.Show()
-        f.Lst_City.SelectedIndex = 0
+        Pick(f.Txt_City, f.Lst_City, city)
         Key(f, f.Txt_Recipient, recipient)
         Key(f, f.Txt_Diagonosis_Y, "06")
         Key(f, f.Txt_Diagonosis_M, "07")
@@ -125,6 +125,25 @@ Public Class EntryTests
         Assert.Equal("データを削除します。" & vbCr & "よろしいですか？" & vbCr, seen(0))
         Assert.Equal("1", Row("T_データ", "eda"))
         Assert.Equal(1, Scalar("SELECT count(*) AS n FROM T_基本", "n"))
+        f.Close()
+    End Sub
+
+    ' A click on a later item of either list takes that item (50, 12), and a code typed after a click keeps its name. The recipient's check digit is for city 6 (Yes, go on).
+    <Fact>
+    Public Sub ListClicksTakeTheirOwnItem()
+        OpenFreshDatabase(JigyoInfo.Enum_JigyoKubun.K03重度心障, Setting)
+        Dim f As Frm_Entry = Nothing
+        Answering(Sub()
+                      f = OpenEntry("123456782", 1)
+                      Key(f, f.Txt_Name, "山田　花子")
+                      KeyClaim(f, "1000", "3000")
+                      Pick(f.Txt_Treatment, f.Lst_Treatment, 2)
+                      Assert.Equal({"50", "屋久島町", "12", "外科"}, {f.Txt_City.Text, f.Lbl_CityName.Text, f.Txt_Treatment.Text, f.Lbl_TreatmentName.Text})
+                      Key(f, f.Txt_Treatment, "11")
+                      Assert.Equal("小児科", f.Lbl_TreatmentName.Text)
+                      f.Cmd_Reg.PerformClick()
+                  End Sub, "Yes", "Yes", "OK")
+        Assert.Equal("'50'|11", Row("T_データ", "code,treatment"))
         f.Close()
     End Sub
 

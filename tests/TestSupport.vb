@@ -41,6 +41,13 @@ Public Module TestSupport
         Return v
     End Function
 
+    ''' <summary>A click on a list item: the code box shows the list, the list takes focus, then the index.</summary>
+    Public Sub Pick(box As TextBox, list As ListBox, index As Integer)
+        box.Focus()
+        list.Focus()
+        list.SelectedIndex = index
+    End Sub
+
     ''' <summary>
     ''' Runs an action while a timer answers each message box it shows with the next of the
     ''' given button texts ("OK", "Yes", "No", "Cancel"; OK once they run out), and returns the

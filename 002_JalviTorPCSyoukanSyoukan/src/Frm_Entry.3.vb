@@ -173,7 +173,8 @@ Partial Friend Class Frm_Entry
             Exit Sub
         End If
 
-        ' Marks that the treatment came from a list click, not from typing.
+        ' Marks, for the TextChanged raised below, that the treatment came from a list click, not
+        ' from typing.
         loClick = True
 
         ' Items must read "code:name". The name goes to the label and the code to the text box. An
@@ -181,6 +182,7 @@ Partial Friend Class Frm_Entry
         Lbl_TreatmentName.Text = Mid$(VB6.GetItemString(Lst_Treatment, Lst_Treatment.SelectedIndex), InStr(VB6.GetItemString(Lst_Treatment, Lst_Treatment.SelectedIndex), ":") + 1)
         Txt_Treatment.Text = VB.Left(VB6.GetItemString(Lst_Treatment, Lst_Treatment.SelectedIndex), InStr(VB6.GetItemString(Lst_Treatment, Lst_Treatment.SelectedIndex), ":") - 1)
         Lst_Treatment.Visible = False
+        loClick = False
 
     End Sub
 

@@ -7,8 +7,8 @@ Partial Friend Class Frm_Entry
 	
 	Private Sub Lst_City_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Lst_City.SelectedIndexChanged
 		If Lst_City.SelectedIndex < 0 Then Exit Sub
-		' Tells TextChanged and Leave that the name came from the list, so they must not blank it
-		' or replace it with item 0.
+		' Tells the TextChanged raised below that the name came from the list, so it must not blank
+		' it or replace it with item 0. Cleared again at the end of the pick.
 		loClick = True
 		
 		' List items have the form "code:name", e.g. "12:Abc" gives name "Abc" here and code "12"
@@ -20,6 +20,7 @@ Partial Friend Class Frm_Entry
 		
 		Txt_Recipient.Focus()
 		Lst_City.Visible = False
+		loClick = False
 		
 	End Sub
 	
@@ -30,6 +31,7 @@ Partial Friend Class Frm_Entry
 		End If
 		'リスト項目を消去する
 		WkStr = Txt_City.Text
+		Lst_City.SelectedIndex = -1
 		Do While Lst_City.Items.Count <> 0
 			Lst_City.Items.RemoveAt(0)
 		Loop 
@@ -103,6 +105,7 @@ Partial Friend Class Frm_Entry
 		End If
 		'リスト項目を消去する
 		WkStr = Txt_Treatment.Text
+		Lst_Treatment.SelectedIndex = -1
 		Do While Lst_Treatment.Items.Count <> 0
 			Lst_Treatment.Items.RemoveAt(0)
 		Loop 

@@ -391,8 +391,8 @@ ErrHandle:
             Exit Sub
         End If
 
-        ' While loFormLoad is True, the TextChanged handlers neither move focus nor query the
-        ' treatment table, so filling the boxes does not jump focus around.
+        ' While loFormLoad is True, the TextChanged handlers do not move focus, so filling the
+        ' boxes does not jump focus around.
         loFormLoad = True
         If lofncInitial() = False Then
             Exit Sub
@@ -745,10 +745,6 @@ ErrHandle:
         Dim wkRet As String
         Dim wkText As String
 
-        If loFormLoad = True Then
-            Exit Sub
-        End If
-
         If loClick = False Then
             Lbl_TreatmentName.Text = ""
         End If
@@ -756,6 +752,7 @@ ErrHandle:
         wkText = Txt_Treatment.Text
 
         ' The list is emptied before the refill so it holds only this query's rows.
+        Lst_Treatment.SelectedIndex = -1
         Do While Lst_Treatment.Items.Count <> 0
             Lst_Treatment.Items.RemoveAt(0)
         Loop
@@ -775,7 +772,7 @@ ErrHandle:
         End If
 
         ' Focus goes to Register on a two-character code, whether typed or filled in above.
-        If Len(Txt_Treatment.Text) = 2 Then
+        If Len(Txt_Treatment.Text) = 2 And loFormLoad = False Then
             Cmd_Reg.Focus()
         End If
 

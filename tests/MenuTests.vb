@@ -41,4 +41,36 @@ Public Class MenuTests
         Assert.Equal(flag = 1, menu.Cmd_Csv.Enabled)
         menu.Close()
     End Sub
+
+    ' 初期設定 opened twice from the menu: a fresh screen each time, its 診療科 list filled once.
+    <Fact>
+    Public Sub MenuOpensAFreshScreenEachTime()
+        OpenFreshDatabase(JigyoInfo.Enum_JigyoKubun.K02ひとり親)
+        Dim menu = OpenMenu(), counts As New List(Of Integer)
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               Dim f = Application.OpenForms.OfType(Of Frm_Est).FirstOrDefault(Function(x) x.Visible)
+                               If f Is Nothing Then Return
+                               counts.Add(f.Lst_Treatment.Items.Count)
+                               f.Close()
+                           End Sub
+        t.Start()
+        menu.Cmd_Est.PerformClick()
+        menu.Cmd_Est.PerformClick()
+        t.Dispose()
+        Assert.Equal({4, 4}, counts)
+        menu.Close()
+    End Sub
+
+    ' Main's handler for an error on the screens: the entry appended to error.log, then the box.
+    <Fact>
+    Public Sub UnhandledErrorIsLoggedAndTold()
+        Dim log = IO.Path.Combine(ProgramFolder, "error.log")
+        IO.File.Delete(log)
+        Dim seen = Answering(Sub() Application_ThreadException(Nothing, New Threading.ThreadExceptionEventArgs(New InvalidOperationException("テスト例外"))))
+        Assert.StartsWith("大変申し訳ございません。", seen(0))
+        Dim text = IO.File.ReadAllText(log)
+        Assert.Contains("例外を捕捉しました。", text)
+        Assert.Contains("テスト例外", text)
+    End Sub
 End Class

@@ -35,12 +35,14 @@ Friend Class Frm_Menu
     Private Sub Cmd_Csv_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Cmd_Csv.Click
         Me.Hide()
         Frm_Csv.ShowDialog()
+        Frm_Csv.Dispose()
         Me.Show()
     End Sub
 
     Private Sub Cmd_Demand_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Cmd_Demand.Click
         Me.Hide()
         Frm_Demand.ShowDialog()
+        Frm_Demand.Dispose()
         Me.Show()
     End Sub
 
@@ -125,6 +127,7 @@ Friend Class Frm_Menu
         If wkErr = False Then
             Me.Hide()
             Frm_Entry.ShowDialog()
+            Frm_Entry.Dispose()
             Me.Show()
         End If
     End Sub
@@ -132,11 +135,13 @@ Friend Class Frm_Menu
     Private Sub Cmd_Est_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Cmd_Est.Click
         Me.Hide()
         Frm_Est.ShowDialog()
+        Frm_Est.Dispose()
         Me.Show()
     End Sub
     Private Sub Cmd_Enc_Click(sender As Object, e As EventArgs) Handles Cmd_Enc.Click
         Me.Hide()
         Frm_Enc.ShowDialog()
+        Frm_Enc.Dispose()
         Me.Show()
     End Sub
 

@@ -61,22 +61,29 @@ Public Class EntryTests
         Return Scalar("SELECT " & String.Join("||'|'||", cols.Split(","c).Select(Function(c) "quote(" & c & ")")) & " AS r FROM " & table & where, "r")
     End Function
 
+    ' City 50, a later list item, clicked; 診療科 typed after that click, then clicked (12), then typed over the click.
     <Fact>
     Public Sub RegisterStoresRecipientAndClaim()
         OpenFreshDatabase(JigyoInfo.Enum_JigyoKubun.K03重度心障, Setting)
         Dim f As Frm_Entry = Nothing
         Dim seen = Answering(Sub()
-                                 f = OpenEntry("123456782")
-                                 Assert.Equal({"1", "令和06年08月", "伊佐市", Drawing.SystemColors.Window.ToArgb().ToString()}, {f.Txt_Eda.Text, f.Txt_Request.Text, f.Lbl_CityName.Text, f.Txt_Name.BackColor.ToArgb().ToString()})
+                                 f = OpenEntry("123456787", 1)
+                                 Assert.Equal({"1", "令和06年08月", "50", "屋久島町", Drawing.SystemColors.Window.ToArgb().ToString()}, {f.Txt_Eda.Text, f.Txt_Request.Text, f.Txt_City.Text, f.Lbl_CityName.Text, f.Txt_Name.BackColor.ToArgb().ToString()})
                                  Key(f, f.Txt_Name, "山田　花子")
                                  KeyClaim(f, "1000", "3000")
+                                 Key(f, f.Txt_Treatment, "11")
+                                 Assert.Equal("小児科", f.Lbl_TreatmentName.Text)
+                                 Key(f, f.Txt_Treatment, "")
+                                 Pick(f.Txt_Treatment, f.Lst_Treatment, 2)
+                                 Assert.Equal({"12", "外科"}, {f.Txt_Treatment.Text, f.Lbl_TreatmentName.Text})
                                  Key(f, f.Txt_Treatment, "10")
+                                 Assert.Equal("内科", f.Lbl_TreatmentName.Text)
                                  Key(f, f.Txt_PublicPay1, "12")
                                  f.Cmd_Reg.PerformClick()
                              End Sub, "Yes", "OK")
         Assert.Equal({"データを登録します。" & vbCr & "よろしいですか？" & vbCr, "登録が完了しました。" & vbCr}, seen)
-        Assert.Equal("'6'|'123456782'|'山田　花子'|'1998-05-20 00:00:00'|1|'06130017'|3|'12'|''", Row("T_基本", "code,recipient,name,birthday,n_insurance,n_insurance_no,n_ratio,PublicPay1,PublicPay2"))
-        Assert.Equal("'6'|'123456782'|'2024-07-01 00:00:00'|1|1000|3000|'2024-08-01 00:00:00'|1|'06130017'|1|3|10|'12'|NULL", Row("T_データ", Cols))
+        Assert.Equal("'50'|'123456787'|'山田　花子'|'1998-05-20 00:00:00'|1|'06130017'|3|'12'|''", Row("T_基本", "code,recipient,name,birthday,n_insurance,n_insurance_no,n_ratio,PublicPay1,PublicPay2"))
+        Assert.Equal("'50'|'123456787'|'2024-07-01 00:00:00'|1|1000|3000|'2024-08-01 00:00:00'|1|'06130017'|1|3|10|'12'|NULL", Row("T_データ", Cols))
         f.Close()
     End Sub
 
@@ -125,25 +132,6 @@ Public Class EntryTests
         Assert.Equal("データを削除します。" & vbCr & "よろしいですか？" & vbCr, seen(0))
         Assert.Equal("1", Row("T_データ", "eda"))
         Assert.Equal(1, Scalar("SELECT count(*) AS n FROM T_基本", "n"))
-        f.Close()
-    End Sub
-
-    ' A click on a later item of either list takes that item (50, 12), and a code typed after a click keeps its name. The recipient's check digit is for city 6 (Yes, go on).
-    <Fact>
-    Public Sub ListClicksTakeTheirOwnItem()
-        OpenFreshDatabase(JigyoInfo.Enum_JigyoKubun.K03重度心障, Setting)
-        Dim f As Frm_Entry = Nothing
-        Answering(Sub()
-                      f = OpenEntry("123456782", 1)
-                      Key(f, f.Txt_Name, "山田　花子")
-                      KeyClaim(f, "1000", "3000")
-                      Pick(f.Txt_Treatment, f.Lst_Treatment, 2)
-                      Assert.Equal({"50", "屋久島町", "12", "外科"}, {f.Txt_City.Text, f.Lbl_CityName.Text, f.Txt_Treatment.Text, f.Lbl_TreatmentName.Text})
-                      Key(f, f.Txt_Treatment, "11")
-                      Assert.Equal("小児科", f.Lbl_TreatmentName.Text)
-                      f.Cmd_Reg.PerformClick()
-                  End Sub, "Yes", "Yes", "OK")
-        Assert.Equal("'50'|11", Row("T_データ", "code,treatment"))
         f.Close()
     End Sub
 

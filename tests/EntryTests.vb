@@ -61,7 +61,7 @@ Public Class EntryTests
         Return Scalar("SELECT " & String.Join("||'|'||", cols.Split(","c).Select(Function(c) "quote(" & c & ")")) & " AS r FROM " & table & where, "r")
     End Function
 
-    ' City 50, a later list item, clicked; 診療科 typed after that click, then clicked (12), then typed over the click.
+    ' City 50, a later list item, clicked; 診療科 typed after that click, a part of a code left (cleared), then clicked (12), then typed over the click.
     <Fact>
     Public Sub RegisterStoresRecipientAndClaim()
         OpenFreshDatabase(JigyoInfo.Enum_JigyoKubun.K03重度心障, Setting)
@@ -73,7 +73,8 @@ Public Class EntryTests
                                  KeyClaim(f, "1000", "3000")
                                  Key(f, f.Txt_Treatment, "11")
                                  Assert.Equal("小児科", f.Lbl_TreatmentName.Text)
-                                 Key(f, f.Txt_Treatment, "")
+                                 Key(f, f.Txt_Treatment, "1")
+                                 Assert.Equal({"", ""}, {f.Txt_Treatment.Text, f.Lbl_TreatmentName.Text})
                                  Pick(f.Txt_Treatment, f.Lst_Treatment, 2)
                                  Assert.Equal({"12", "外科"}, {f.Txt_Treatment.Text, f.Lbl_TreatmentName.Text})
                                  Key(f, f.Txt_Treatment, "10")
@@ -152,6 +153,41 @@ Public Class EntryTests
         Assert.StartsWith("合計点数より求めた金額と自己負担支払額に差額が発生しています。", seen(4))
         Assert.Equal(5, seen.Count)
         Assert.Equal(0, Scalar("SELECT (SELECT count(*) FROM T_基本) + count(*) AS n FROM T_データ", "n"))
+        f.Close()
+    End Sub
+
+    ' A birth after the treatment month but within the billing month (令和6年8月2日) is ERR06 alone: ERR03 is for births after the billing month.
+    <Fact>
+    Public Sub BirthInTheBillingMonthIsOnlyAfterTheTreatmentMonth()
+        OpenFreshDatabase(JigyoInfo.Enum_JigyoKubun.K03重度心障, Setting)
+        Dim f As Frm_Entry = Nothing
+        Dim seen = Answering(Sub()
+                                 f = OpenEntry("123456782")
+                                 Key(f, f.Txt_Name, "山田　花子")
+                                 KeyClaim(f, "1000", "3000")
+                                 f.Cbo_BD.SelectedIndex = 0
+                                 Key(f, f.Txt_BD_Y, "06") : Key(f, f.Txt_BD_M, "08") : Key(f, f.Txt_BD_D, "02")
+                                 f.Cmd_Reg.PerformClick()
+                             End Sub, "Yes", "OK")
+        Assert.Equal({"[ERR06]"}, seen(1).Split(vbCr).Where(Function(l) l.StartsWith("[")).Select(Function(l) l.Substring(0, 7)))
+        f.Close()
+    End Sub
+
+    ' A recipient stored without an insurance type is found; an eleventh branch is named in a message instead of failing the branch list.
+    <Fact>
+    Public Sub BranchListTellsOfMoreThanTenBranches()
+        OpenFreshDatabase(JigyoInfo.Enum_JigyoKubun.K03重度心障, Setting, Person, "INSERT INTO T_データ SELECT '6','123456782','2024-07-01 00:00:00',e,1000,3000,'2024-08-01 00:00:00',1,'06130017',1,3,10,'12',NULL" &
+                          " FROM (WITH RECURSIVE n(e) AS (SELECT 1 UNION ALL SELECT e + 1 FROM n WHERE e < 11) SELECT e FROM n)", "UPDATE T_基本 SET n_insurance = NULL")
+        Dim f As Frm_Entry = Nothing, shown = 0
+        Dim seen = Answering(Sub()
+                                 f = OpenEntry("123456782")
+                                 Refer(f, Sub(s)
+                                              shown = Enumerable.Range(0, 10).Count(Function(i) s.Txt_edaban(i).Visible)
+                                              s.Close()
+                                          End Sub)
+                             End Sub)
+        Assert.Equal({"枝番が１０を超えています。"}, seen)
+        Assert.Equal(10, shown)
         f.Close()
     End Sub
 End Class

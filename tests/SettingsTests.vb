@@ -49,13 +49,15 @@ Public Class SettingsTests
         Assert.DoesNotContain("設定機能にて、項目を設定してください。" & vbCr, Menu())
     End Sub
 
-    ' Reopened with 12 stored, the screen names it; a click on a later list item stores that item.
+    ' Reopened with 12 stored, the screen names it; a part of a code gets no name; a click on a later list item stores that item.
     <Fact>
     Public Sub EstShowsTheStoredTreatmentAndStoresAClickedOne()
         OpenFreshDatabase(JigyoInfo.Enum_JigyoKubun.K03重度心障, "UPDATE T_設定 SET type=1, kencd='46', tencd='1', no='1234560', name='医院', insurance=1, treatment=12")
         Dim f As New Frm_Est
         f.Show()
         Assert.Equal("外科", f.Lbl_TreatmentName.Text)
+        f.Txt_Treatment.Focus() : f.Txt_Treatment.Text = "1" : f.Txt_Name.Focus()
+        Assert.Equal("", f.Lbl_TreatmentName.Text)
         f.Txt_Treatment.Text = ""
         Pick(f.Txt_Treatment, f.Lst_Treatment, 1)
         Answering(AddressOf f.Cmd_Reg.PerformClick, "Yes", "OK")

@@ -477,6 +477,7 @@ JMP_ERR:
 				'元号コード取得
 				wkSQL = ""
 				wkSQL = wkSQL & "SELECT * FROM T_元号 WHERE name='" & Replace(sWareki, "'", "''") & "'" & vbCr
+				rsAdd.Close()
 				rsAdd = gbSess.OpenRecordset(wkSQL, DAO.RecordsetTypeEnum.dbOpenSnapshot)
 				
 				With rsAdd

@@ -411,7 +411,7 @@ Label1:
         make_msg = ""
         make_msg = make_msg & "登録が完了しました。" & Chr(13)
         MsgBox(make_msg, MsgBoxStyle.Information + MsgBoxStyle.OKOnly, "処理確認")
-        ' The recordsets are closed only on the success path, after the commit and the message.
+        ' On success the recordsets are closed after the commit and the message; Label1 closes them on an error.
         Rs.Close()
         tSet.Close()
         Rs = Nothing
@@ -430,6 +430,8 @@ Label1:
         Exit Sub
 
 Label1:
+        If Rs IsNot Nothing Then Rs.Close()
+        If tSet IsNot Nothing Then tSet.Close()
         wkSess.Rollback()
         Cursor.Current = Cursors.Default
         MsgBox("予期せぬエラーです。" & vbCrLf & "エラーコード：" & Str(Err.Number) & vbCrLf & Err.Description, MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, "エラー")

@@ -98,7 +98,7 @@ Partial Friend Class Frm_Entry
                 Msg = ""
                 Msg = Msg & "請求月より37ヶ月以上過去の年月が入力されていますが、" & vbCr
                 Msg = Msg & "登録してもよろしいですか？" & vbCr
-                Ret = MsgBox(Msg, MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.Critical, "入力チェック")
+                Ret = MsgBox(Msg, MsgBoxStyle.YesNo + MsgBoxStyle.Question, "入力チェック")
                 If Ret = vbNo Then
                     Txt_Diagonosis_Y.Focus()
                     Cancel = True
@@ -479,7 +479,7 @@ EventExitSub:
                 Msg = ""
                 Msg = Msg & "受給者番号は正しいですか？" & vbCr
                 Msg = Msg & "処理を継続しますか？" & vbCr
-                Ret = MsgBox(Msg, MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.Critical, "入力チェック")
+                Ret = MsgBox(Msg, MsgBoxStyle.YesNo + MsgBoxStyle.Question, "入力チェック")
                 ' A mismatch is only a warning. No returns focus and skips unlocking; Yes carries
                 ' on.
                 If Ret = vbNo Then

@@ -177,11 +177,12 @@ Partial Class Frm_Entry
                     Txt_BD_D.Text = ""
                 End If
 
-                strWork = Trim(.Fields("n_insurance").Value)
+                strWork = Trim(IIf(IsDBNull(.Fields("n_insurance").Value), "", .Fields("n_insurance").Value))
                 For intLoopCounter = 0 To Cbo_Insurance.Items.Count - 1
-                    ' CDbl raises an error on an empty or non-numeric value, which jumps to
-                    ' Err_Handler. If no item data matches, the previous selection stays.
-                    If CDbl(strWork) = VB6.GetItemData(Cbo_Insurance, intLoopCounter) Then
+                    ' A Null or blank value selects nothing new. CDbl raises an error on a
+                    ' non-numeric value, which jumps to Err_Handler. If no item data matches, the
+                    ' previous selection stays.
+                    If strWork <> "" AndAlso CDbl(strWork) = VB6.GetItemData(Cbo_Insurance, intLoopCounter) Then
                         Cbo_Insurance.SelectedIndex = intLoopCounter
                         Exit For
                     End If
@@ -299,8 +300,10 @@ Partial Class Frm_Entry
         lofncSearchData = True
         Exit Function
 
-' Any error shows its number and description and returns False.
+' Any error closes the open recordsets, shows its number and description and returns False.
 Err_Handler:
+        If RECW IsNot Nothing Then RECW.Close()
+        If RECW2 IsNot Nothing Then RECW2.Close()
         System.Windows.Forms.Cursor.Current = Cursors.Default
         MsgBox("予期せぬエラーです。" & vbNewLine & _
                "エラーコード：" & Str(Err.Number) & vbNewLine & _

@@ -124,9 +124,9 @@ Partial Friend Class Frm_Entry
 
         '3)生年月日が請求年月の翌月の１日以降の場合はエラー
         If Not bErrFlg Then
-            ' The birthday is compared with the first day of the request month. A failure here
-            ' does not set bErrFlg, so the diagnosis check below still runs.
-            If (WarekiKanjiggyyMMddToDateTime(szBirthday) > WarekiKanjiggyyMMddToDateTime(Txt_Request.Text & "01日")) Then
+            ' The birthday is compared with the first day of the month after the request month. A
+            ' failure here does not set bErrFlg, so the diagnosis check below still runs.
+            If (WarekiKanjiggyyMMddToDateTime(szBirthday) >= WarekiKanjiggyyMMddToDateTime(Txt_Request.Text & "01日").AddMonths(1)) Then
                 Call lofncComMessageArray("ERR03", szMsgAry, False, "生年月日", "")
                 Call losubCheckFirstErr(typ_FirstErr, Txt_BD_Y, "ERR03", "生年月日", "")
                 Txt_BD_Y.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
@@ -320,7 +320,7 @@ Partial Friend Class Frm_Entry
                 ' The last character is the check digit. The rest is left-padded with zeros to 10
                 ' digits before the digit is computed: "06123456" becomes "0000612345", and the
                 ' result is compared with "6".
-                szBuff = szBuff & Microsoft.VisualBasic.Left(Trim(Txt_InsuranceNo.Text), Len(Txt_InsuranceNo.Text) - 1)
+                szBuff = szBuff & Microsoft.VisualBasic.Left(Trim(Txt_InsuranceNo.Text), Len(Trim(Txt_InsuranceNo.Text)) - 1)
                 szBuff = Microsoft.VisualBasic.Right(szBuff, 10)
 
                 If (lofncCheckDigit(szBuff) <> Microsoft.VisualBasic.Right(Trim(Txt_InsuranceNo.Text), 1)) Then
@@ -351,7 +351,7 @@ Partial Friend Class Frm_Entry
                     szMsg = szMsg & "登録してもよろしいですか？" & Chr(13)
 
                     szResult = MsgBox(szMsg, MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "入力チェック")
-                    If szResult = CStr(7) Then Txt_Total.Focus() : GoTo LoRtn
+                    If szResult = CStr(7) Then Txt_Total.Focus() : Data_Onm.Close() : GoTo LoRtn
                 End If
             Else
                 ' Here Txt_Total is an amount, so it skips the ×10: 10,000 at rate 3 gives 3,000.
@@ -363,11 +363,12 @@ Partial Friend Class Frm_Entry
                     szMsg = szMsg & "登録してもよろしいですか？" & Chr(13)
 
                     szResult = MsgBox(szMsg, MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "入力チェック")
-                    If szResult = CStr(7) Then Txt_Total.Focus() : GoTo LoRtn
+                    If szResult = CStr(7) Then Txt_Total.Focus() : Data_Onm.Close() : GoTo LoRtn
                 End If
             End If
 
             '診療年月・受療者・整理番号・保険・保険者番号・入院外来が同じものがある時は警告
+            Data_Onm.Close()
             Data_Onm = gbSess.OpenRecordset("SELECT tencd FROM T_設定 ", RecordsetTypeEnum.dbOpenSnapshot)
             ' The duplicate check is skipped entirely when tencd is "4".
             If ((Data_Onm.Fields("tencd").Value)).ToString <> "4" Then

@@ -62,7 +62,8 @@ Partial Friend Class Frm_Entry
 	Private Sub Txt_City_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Txt_City.Leave
 		If loKeyLock = True Then Exit Sub
 		If Txt_City.Text <> "" Then
-			If loClick = False Then
+			' Without a click, the name is taken only from a first row that is the typed code.
+			If loClick = False And Lst_City.Items.Count > 0 AndAlso VB6.GetItemString(Lst_City, 0).StartsWith(Txt_City.Text & ":") Then
 				Lbl_CityName.Text = Mid(VB6.GetItemString(Lst_City, 0), InStr(VB6.GetItemString(Lst_City, 0), ":") + 1)
 			Else
 				loClick = False
@@ -146,7 +147,7 @@ Partial Friend Class Frm_Entry
 	
 	Private Sub Txt_Treatment_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Txt_Treatment.Leave
 		If Txt_Treatment.Text <> "" Then
-			If Not loClick Then
+			If Not loClick And Lst_Treatment.Items.Count > 0 AndAlso VB6.GetItemString(Lst_Treatment, 0).StartsWith(Txt_Treatment.Text & ":") Then
 				Lbl_TreatmentName.Text = Mid(VB6.GetItemString(Lst_Treatment, 0), InStr(VB6.GetItemString(Lst_Treatment, 0), ":") + 1)
 			Else
 				loClick = False

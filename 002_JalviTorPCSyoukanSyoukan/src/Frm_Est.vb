@@ -170,9 +170,6 @@ Friend Class Frm_Est
             If MsgBox("機関番号が変更されたので、入力画面にてすでに入力されているデータは削除されます。" & vbCrLf & "よろしいですか？", MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "処理確認") = MsgBoxResult.Yes Then
                 ' Every row of T_データ is removed, not only rows tied to the old number.
                 gbSess.Execute("DELETE FROM T_データ")
-                ' The baseline is moved to the new number here, before the settings row is
-                ' written.
-                loSvKikanNo = Txt_No_Pref.Text & Txt_No_Mark.Text & Txt_No.Text & Txt_No_Eda.Text
             Else
                 wkSess.Rollback()
                 Exit Sub
@@ -279,6 +276,8 @@ Friend Class Frm_Est
         End With
 
         wkSess.CommitTrans()
+        ' The baseline moves to the new number only once the settings row is written.
+        loSvKikanNo = Txt_No_Pref.Text & Txt_No_Mark.Text & Txt_No.Text & Txt_No_Eda.Text
 
 
         wkMsg = ""
@@ -708,10 +707,10 @@ ErrHandle:
 
         If Txt_Treatment.Text <> "" Then
 
-            ' Without a click, the label takes the name of the first list row, which is the first
-            ' code starting with the typed text.
+            ' Without a click, the label takes the name of the first list row when that row is the
+            ' typed code; a partial code gets no name and is stored as Null.
             If loClick = False Then
-                If Lst_Treatment.Items.Count > 0 Then
+                If Lst_Treatment.Items.Count > 0 AndAlso VB6.GetItemString(Lst_Treatment, 0).StartsWith(Txt_Treatment.Text & ":") Then
                     Lbl_TreatmentName.Text = Microsoft.VisualBasic.Mid(VB6.GetItemString(Lst_Treatment, 0), InStr(VB6.GetItemString(Lst_Treatment, 0), ":") + 1)
                 End If
             Else

@@ -46,7 +46,8 @@ Partial Friend Class Frm_SubEntry
         Dim recipient As String
         recipient = Trim(Frm_Entry.Txt_Recipient.Text)
 
-        If Not mainrs.EOF Then
+        ' With WK_データ empty, Max gives one row holding Null.
+        If Not mainrs.EOF AndAlso Not IsDBNull(mainrs.Fields("枝番の最大").Value) Then
             mainrs.MoveFirst()
             Dim edano As String
             ' Example: with branches 1, 2 and 5 stored, the maximum is 5, so the new branch
@@ -55,8 +56,9 @@ Partial Friend Class Frm_SubEntry
             Frm_Entry.Txt_Eda.Text = edano
 
         Else
-            Exit Sub   'ADD 2012.2
+            mainrs.Close() : Exit Sub   'ADD 2012.2
         End If
+        mainrs.Close()
 
         sql = ""
         sql &= "SELECT * " & vbCr
@@ -124,6 +126,7 @@ Partial Friend Class Frm_SubEntry
 
             End If
         End With
+        sRecordsetType.Close()
 
         ' A new branch starts with empty amounts. Only the master and default data are prefilled.
         Frm_Entry.Txt_Total.Text = ""
@@ -244,14 +247,16 @@ Partial Friend Class Frm_SubEntry
                 rs.MoveNext()
                 i2 += 1
 
-                If i2 > 11 Then
+                If i2 = 10 And Not rs.EOF Then
                     MsgBox("枝番が１０を超えています。")
+                    rs.Close()
                     Exit Sub
                 ElseIf i2 = 10 Then
                     Cmd_tuika.Visible = False
                 End If
             End While
         End If
+        rs.Close()
 
         Dim rsSetting As DAO.Recordset = gbSess.OpenRecordset("SELECT * FROM T_設定", DAO.RecordsetTypeEnum.dbOpenSnapshot)
         With rsSetting
@@ -268,6 +273,7 @@ Partial Friend Class Frm_SubEntry
                     Label4.Text = "請求金額"
             End Select
         End With
+        rsSetting.Close()
 
     End Sub
     Private Sub Txt_edaban_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Txt_edaban.DoubleClick
@@ -353,6 +359,7 @@ Partial Friend Class Frm_SubEntry
 
             End If
         End With
+        sRecordsetType.Close()
 
         select_sql = ""
         select_sql &= "SELECT * " & vbCr
@@ -369,7 +376,7 @@ Partial Friend Class Frm_SubEntry
         With RecordsetType
 
             ' If no stored record matches, the amounts are cleared instead of keeping the previous
-            ' branch's values.
+            ' branch's values, and the other fields keep the recipient's.
             If Not .EOF Then
                 Frm_Entry.Txt_Total.Text = VB6.Format(.Fields("total").Value, "#,###,###,###")
                 Frm_Entry.Txt_Payment.Text = VB6.Format(.Fields("payment").Value, "#,###,###,###")
@@ -378,38 +385,41 @@ Partial Friend Class Frm_SubEntry
                 Frm_Entry.Txt_Payment.Text = ""
             End If
 
-            ydataset = Trim(.Fields("insurance").Value)
-            For i = 0 To Frm_Entry.Cbo_Insurance.Items.Count - 1
-                If VB6.GetItemData(Frm_Entry.Cbo_Insurance, i) = ydataset Then
-                    Frm_Entry.Cbo_Insurance.SelectedIndex = i
-                    Exit For
+            ' The other fields are loaded only from a stored record.
+            If Not .EOF Then
+                ydataset = Trim(.Fields("insurance").Value)
+                For i = 0 To Frm_Entry.Cbo_Insurance.Items.Count - 1
+                    If VB6.GetItemData(Frm_Entry.Cbo_Insurance, i) = ydataset Then
+                        Frm_Entry.Cbo_Insurance.SelectedIndex = i
+                        Exit For
+                    End If
+                Next i
+
+                Frm_Entry.Txt_InsuranceNo.Text = IIf(IsDBNull(.Fields("insurance_no").Value), "", .Fields("insurance_no").Value)
+
+                ydataset = Trim(.Fields("hospitalization").Value)
+                For i = 0 To Frm_Entry.Cbo_Hospitalization.Items.Count - 1
+                    If VB6.GetItemData(Frm_Entry.Cbo_Hospitalization, i) = ydataset Then
+                        Frm_Entry.Cbo_Hospitalization.SelectedIndex = i
+                        Exit For
+                    End If
+                Next i
+
+                Frm_Entry.Txt_Rate.Text = IIf(IsDBNull(.Fields("ratio").Value), "", .Fields("ratio").Value)
+                If Frm_Entry.Txt_Rate.Text <> "" Then Frm_Entry.Lbl_RateName.Text = Mid(VB6.GetItemString(Frm_Entry.Lst_Rate, 0), InStr(VB6.GetItemString(Frm_Entry.Lst_Rate, 0), ":") + 1)
+                ' A rate code is not kept without a name beside it.
+                If Frm_Entry.Lbl_RateName.Text = "" Then
+                    Frm_Entry.Txt_Rate.Text = ""
                 End If
-            Next i
 
-            Frm_Entry.Txt_InsuranceNo.Text = IIf(IsDBNull(.Fields("insurance_no").Value), "", .Fields("insurance_no").Value)
-
-            ydataset = Trim(.Fields("hospitalization").Value)
-            For i = 0 To Frm_Entry.Cbo_Hospitalization.Items.Count - 1
-                If VB6.GetItemData(Frm_Entry.Cbo_Hospitalization, i) = ydataset Then
-                    Frm_Entry.Cbo_Hospitalization.SelectedIndex = i
-                    Exit For
+                Frm_Entry.Txt_Treatment.Text = IIf(IsDBNull(.Fields("treatment").Value), "", .Fields("treatment").Value)
+                Frm_Entry.Lst_Treatment.Visible = False
+                If Frm_Entry.Txt_Treatment.Text <> "" Then
+                    If i_dataset = False Then Frm_Entry.Lbl_TreatmentName.Text = Mid(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), InStr(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), ":") + 1)
                 End If
-            Next i
-
-            Frm_Entry.Txt_Rate.Text = IIf(IsDBNull(.Fields("ratio").Value), "", .Fields("ratio").Value)
-            If Frm_Entry.Txt_Rate.Text <> "" Then Frm_Entry.Lbl_RateName.Text = Mid(VB6.GetItemString(Frm_Entry.Lst_Rate, 0), InStr(VB6.GetItemString(Frm_Entry.Lst_Rate, 0), ":") + 1)
-            ' A rate code is not kept without a name beside it.
-            If Frm_Entry.Lbl_RateName.Text = "" Then
-                Frm_Entry.Txt_Rate.Text = ""
-            End If
-
-            Frm_Entry.Txt_Treatment.Text = IIf(IsDBNull(.Fields("treatment").Value), "", .Fields("treatment").Value)
-            Frm_Entry.Lst_Treatment.Visible = False
-            If Frm_Entry.Txt_Treatment.Text <> "" Then
-                If i_dataset = False Then Frm_Entry.Lbl_TreatmentName.Text = Mid(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), InStr(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), ":") + 1)
-            End If
-            If Frm_Entry.Lbl_TreatmentName.Text = "" Then
-                Frm_Entry.Txt_Treatment.Text = ""
+                If Frm_Entry.Lbl_TreatmentName.Text = "" Then
+                    Frm_Entry.Txt_Treatment.Text = ""
+                End If
             End If
 
         End With

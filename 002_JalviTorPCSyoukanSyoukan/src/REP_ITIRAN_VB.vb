@@ -51,8 +51,12 @@ Public Class REP_ITIRAN_VB
         Dim rs As DAO.Recordset = gbSess.OpenRecordset(_IC.SQL, DAO.RecordsetTypeEnum.dbOpenSnapshot)
         ' With no matching records, no workbook is built and no preview opens.
         If rs.EOF Then
+            rs.Close()
             Exit Sub
         End If
+        ' A snapshot counts only the records visited, so the last one is visited before RecordCount is read.
+        rs.MoveLast()
+        rs.MoveFirst()
 
         Using xlsReport = New GARTENIX.PC.Common.VBPrint10.Xls.XlsReport
             xlsReport.FileName = My.Application.Info.DirectoryPath & "\excel\一覧表.xlsx"
@@ -148,6 +152,7 @@ Public Class REP_ITIRAN_VB
             End Using
 
         End Using
+        rs.Close()
 
     End Sub
 

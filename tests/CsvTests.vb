@@ -76,6 +76,14 @@ Public Class CsvTests
         If names.Length > 0 Then Assert.Equal((names(1).Length \ 16 + 1) * 16, names(0).Length)
     End Sub
 
+    ' A claim whose recipient has no T_基本 row stops the export; once the data is right the next export works.
+    <Fact>
+    Public Sub CsvWorksAgainAfterAnExportThatFailed()
+        Dim dir = NewFolder("csv")
+        Assert.StartsWith("予期せぬエラーです。", WriteCsv(JigyoInfo.Enum_JigyoKubun.K03重度心障, dir, Claim("6", "000000099", "", "", 1, 80, 240, "2024-08-01", 1, 11, "")(1)).Single())
+        Assert.Equal({"ＣＳＶ出力終了しました。" & vbCr}, WriteCsv(JigyoInfo.Enum_JigyoKubun.K03重度心障, dir))
+    End Sub
+
     ' A real Enter in the path box reaches the form's KeyDown (KeyPreview) with the box active.
     <Fact>
     Public Sub EnterInThePathBoxMovesOn()

@@ -441,6 +441,10 @@ cmd_markan_sub_exit:
 
 Cmd_Reg_Click_Err:
 
+        '開いたままの出力ファイルとレコードセットを閉じる
+        If FileNo <> 0 Then FileClose(FileNo)
+        If Not Rs_Sh Is Nothing Then Rs_Sh.Close()
+
         Select Case Err.Number
             '容量不足
             Case 61

@@ -53,6 +53,8 @@ Public Class Frm_Enc
                 ' The extension is kept exactly as written, so "Data.CSV" gives "Data-C.CSV".
                 _InputFilename = GetFileNameWithoutExtension(OFD_Input.FileName)
                 _inputFileExtension = GetExtension(OFD_Input.FileName)
+                '出力フォルダ設定済みなら、出力ファイル名を新しい入力ファイル名に合わせる
+                If Txt_OutputPath.Text <> "" Then Txt_OutputPath.Text = Combine(GetDirectoryName(Txt_OutputPath.Text), Enc_Filename())
             Else
                 ' Leaving the box empty keeps the folder button and the run button refusing to
                 ' proceed until a valid file is picked.
@@ -210,8 +212,8 @@ ErrorProc:
     End Sub
 
     ''' <summary>
-    ''' For example, "data.csv" gives "data-C.csv". This runs when the folder is picked, using the
-    ''' input name stored at that moment.
+    ''' For example, "data.csv" gives "data-C.csv". This runs when the folder is picked, and again
+    ''' when another input file is accepted after that, using the input name stored at that moment.
     ''' </summary>
     Private Function Enc_Filename() As String
         Dim RetStr As String = ""

@@ -185,11 +185,13 @@ Public Class Frm_Enc
             '出力ファイルが存在する場合
             If MsgBox("すでに暗号化ファイルが存在しています。" & vbNewLine &
                    "上書きしてもよろしいでしょうか？", MsgBoxStyle.YesNo, "確認") = vbYes Then
-                ' File.Move throws if the target already exists, so the old file must be deleted
-                ' before the move.
-                Call File.Delete(Txt_OutputPath.Text)
                 HybridEncryption.EncryptFile_Hybrid(Txt_InputPath.Text, EncPath)
+                ' File.Move throws if the target already exists, so the old file must be deleted
+                ' before the move; it is kept until the new file exists.
+                Call File.Delete(Txt_OutputPath.Text)
                 File.Move(EncPath, Txt_OutputPath.Text)
+            Else
+                Exit Sub
             End If
 
         End If

@@ -384,7 +384,6 @@ Friend Class Frm_Csv
             ' On No, the existing encrypted file is kept and nothing new is encrypted, but the
             ' plain file below is still handled.
             If MsgBox("すでに暗号化ファイルが存在しています。" & vbCrLf & "上書きしてもよろしいでしょうか？", MsgBoxStyle.YesNo, "確認") = MsgBoxResult.Yes Then
-                File.Delete(loFile2)
                 '暗号化を実装
                 '要件によって、暗号化方式を選択する
                 If (JigyoInfo.Instance.JigyoKubun = JigyoInfo.Enum_JigyoKubun.K03重度心障) Then
@@ -395,6 +394,8 @@ Friend Class Frm_Csv
                     EncryptFile(loFile1, loFruteFile, "<ENCRYPTION_PASSWORD>")
                 End If
 
+                '古い暗号化ファイルは新しいファイルができてから削除する
+                File.Delete(loFile2)
                 File.Move(loFruteFile, loFile2)
             End If
         End If
@@ -647,8 +648,8 @@ DrvCsv_Change_Err:
         Rs_Sh = gbSess.OpenRecordset(strSQL, DAO.RecordsetTypeEnum.dbOpenSnapshot)
 
         If Rs_Sh.EOF = False Then
-            ' A stored path is used as it stands, and a null path falls back to the desktop.
-            If Not IsDBNull(Rs_Sh.Fields("path").Value) Or Rs_Sh.Fields("path").Value.ToString.Trim <> "" Then
+            ' A stored path is used as it stands, and a null or empty path falls back to the desktop.
+            If Not IsDBNull(Rs_Sh.Fields("path").Value) AndAlso Rs_Sh.Fields("path").Value.ToString.Trim <> "" Then
                 strPath = Trim(Rs_Sh.Fields("path").Value)
             Else
                 strPath = My.Computer.FileSystem.SpecialDirectories.Desktop

@@ -53,6 +53,8 @@ Public Class Frm_Enc
                 ' The extension is kept exactly as written, so "Data.CSV" gives "Data-C.CSV".
                 _InputFilename = GetFileNameWithoutExtension(OFD_Input.FileName)
                 _inputFileExtension = GetExtension(OFD_Input.FileName)
+                '出力フォルダ設定済みなら、出力ファイル名を新しい入力ファイル名に合わせる
+                If Txt_OutputPath.Text <> "" Then Txt_OutputPath.Text = Combine(GetDirectoryName(Txt_OutputPath.Text), Enc_Filename())
             Else
                 ' Leaving the box empty keeps the folder button and the run button refusing to
                 ' proceed until a valid file is picked.
@@ -183,11 +185,13 @@ Public Class Frm_Enc
             '出力ファイルが存在する場合
             If MsgBox("すでに暗号化ファイルが存在しています。" & vbNewLine &
                    "上書きしてもよろしいでしょうか？", MsgBoxStyle.YesNo, "確認") = vbYes Then
-                ' File.Move throws if the target already exists, so the old file must be deleted
-                ' before the move.
-                Call File.Delete(Txt_OutputPath.Text)
                 HybridEncryption.EncryptFile_Hybrid(Txt_InputPath.Text, EncPath)
+                ' File.Move throws if the target already exists, so the old file must be deleted
+                ' before the move; it is kept until the new file exists.
+                Call File.Delete(Txt_OutputPath.Text)
                 File.Move(EncPath, Txt_OutputPath.Text)
+            Else
+                Exit Sub
             End If
 
         End If
@@ -210,8 +214,8 @@ ErrorProc:
     End Sub
 
     ''' <summary>
-    ''' For example, "data.csv" gives "data-C.csv". This runs when the folder is picked, using the
-    ''' input name stored at that moment.
+    ''' For example, "data.csv" gives "data-C.csv". This runs when the folder is picked, and again
+    ''' when another input file is accepted after that, using the input name stored at that moment.
     ''' </summary>
     Private Function Enc_Filename() As String
         Dim RetStr As String = ""

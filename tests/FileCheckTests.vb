@@ -49,12 +49,18 @@ Public Class FileCheckTests
         Dim folder As String = Nothing
         Dim menu = Setup(folder)
         Assert.Equal({"ＣＳＶファイルが登録されていないか、名称が正しくありません。" & vbCr & "当月のＣＳＶファイル名 = [ " & FileName & " ]"}, RunCheck(menu, folder))
-        WriteCsv(folder, Head, Claim("000012345", "5", "50607"), Claim("000012346", "3", "50608"), Claim("0000012347", "3", "50607"))
+        ' A header whose detail count is not a number stops the check with an error, and leaves no file open.
+        WriteCsv(folder, Head.Replace(",3,", ",3件,"))
+        Assert.ThrowsAny(Of Exception)(Sub() RunCheck(menu, folder))
+        WriteCsv(folder, Head.Replace(",3,", ",5,"), Claim("000012345", "5", "50607"), Claim("000012346", "3", "50608"), Claim("0000012347", "3", "50607"),
+                 Claim("000012348", "3", "50607").Replace("3000", "3000円"), Claim("000012349", "3", "R0607"))
         Dim log = Path.Combine(ProgramFolder, FileName & "_Error.txt")
         For run = 1 To 2
             Assert.Equal({"ファイルデータにエラーがあります。" & vbCr & "内容を確認して下さい。"}, RunCheck(menu, folder))
             Dim lines = File.ReadAllLines(log)
-            Assert.Equal(6, lines.Length)
+            Assert.Equal(8, lines.Length)
+            Assert.StartsWith(FileName & " /エラー/自己負担支払額が数値ではない　", lines(6))
+            Assert.StartsWith(FileName & " /エラー/実診療年月が数値ではない　", lines(7))
             Assert.Equal("ひとり親家庭等医療　ファイルデータ確認リスト", lines(0))
             Assert.StartsWith("ファイル名            /種類  /内容", lines(2))
             Assert.StartsWith(FileName & " /エラー/割合値不正　", lines(3))

@@ -651,6 +651,8 @@ Friend Class Frm_Menu
         Dim wkIdx2 As Short
         Dim wkParam As String
 
+        On Error GoTo losubFdChk_Err
+
         With FolderBrowserDialog1
             .Description = "国保連合会提出用情報のチェックを行います。フォルダーを選択してください"
 
@@ -845,6 +847,12 @@ Friend Class Frm_Menu
                 MsgBox(wkSQL, vbInformation, "エラーなし")
             End If
         End If
+        Exit Sub
+
+losubFdChk_Err:
+        ' 途中のエラーでもＣＳＶとエラーログを閉じ、次回のチェックで開けるようにしてから呼出元へ返す
+        FileClose(5, 4)
+        Throw Err.GetException()
     End Sub
 
     ''' <summary>
@@ -1141,7 +1149,7 @@ Friend Class Frm_Menu
                 If Len(loString(9)) = 7 Then    '２０１１年問題　２０１２年の内容開始時に有効
                     wkSQL = ""
                     wkSQL = wkSQL & String.Format("SELECT * FROM {0} ", JigyoInfo.Instance.生年月日元号マスタ) & vbCr
-                    wkSQL = wkSQL & " WHERE code = " & Microsoft.VisualBasic.Left(loString(9), 1)
+                    wkSQL = wkSQL & " WHERE code = " & CLng(Microsoft.VisualBasic.Left(loString(9), 1))
                     wkRS = gbSess.OpenRecordset(wkSQL)
                     With wkRS
                         If Not .EOF Then
@@ -1304,7 +1312,11 @@ Friend Class Frm_Menu
                 loString(17) = loString(4)
             End If
 
-            If Not Len(loString(17)) = 5 Then
+            If IsNumeric(loString(17)) = False Then
+                loRErrFlg = True
+                Call losubErrlog(2, "実診療年月が数値ではない")
+                Exit Sub
+            ElseIf Not Len(loString(17)) = 5 Then
                 loRErrFlg = True
                 Call losubErrlog(2, "実診療年月の文字数不正")
                 Exit Sub
@@ -1314,7 +1326,7 @@ Friend Class Frm_Menu
 
             wkSQL = ""
             wkSQL = wkSQL & "SELECT * FROM T_元号 " & vbCr
-            wkSQL = wkSQL & " WHERE code = " & Microsoft.VisualBasic.Left(loString(17), 1)
+            wkSQL = wkSQL & " WHERE code = " & CLng(Microsoft.VisualBasic.Left(loString(17), 1))
             wkRS = gbSess.OpenRecordset(wkSQL)
             With wkRS
                 If Not .EOF Then
@@ -1397,13 +1409,14 @@ Friend Class Frm_Menu
                 End If
             Else
                 ' This changes loString itself. Checks that continue after a log call see points
-                ' and payment truncated to integers, for example "12.7" becomes "12".
-                If loString(15) = "" Then
+                ' and payment truncated to integers, for example "12.7" becomes "12", and an empty
+                ' or non-numeric value as "0".
+                If Not IsNumeric(loString(15)) Then
                     loString(15) = "0"
                 Else
                     loString(15) = Int(loString(15))
                 End If
-                If loString(16) = "" Then
+                If Not IsNumeric(loString(16)) Then
                     loString(16) = "0"
                 Else
                     loString(16) = Int(loString(16))

@@ -394,6 +394,7 @@ Friend Class Frm_Menu
                     .Edit()
                     .Fields("Ver").Value = 1.01
                     .Update()
+                    .Close()
                 End With
             End If
         End With
@@ -415,6 +416,7 @@ Friend Class Frm_Menu
                         .Edit()
                         .Fields("Ver").Value = 1.11
                         .Update()
+                        .Close()
                     End With
 
                     Exit While
@@ -441,6 +443,7 @@ Friend Class Frm_Menu
                     .Edit()
                     .Fields("Ver").Value = 1.12
                     .Update()
+                    .Close()
                 End With
             End If
         End With
@@ -633,6 +636,7 @@ Friend Class Frm_Menu
             ' not updated in this call.
             Set_EncryptionFlg()
         End If
+        RecSetting.Close()
 
     End Sub
 
@@ -1156,6 +1160,7 @@ losubFdChk_Err:
                             wkGengoName_S = .Fields("name").Value
                         End If
                     End With
+                    wkRS.Close()
                     wkYear = wkGengoName_S & Mid(loString(9), 2, 2) & "年" & VB6.Format(Mid(loString(9), 4, 2), "00") & "月"
                 Else
                 End If
@@ -1333,6 +1338,7 @@ losubFdChk_Err:
                     wkJituGengoName = .Fields("name").Value
                 End If
             End With
+            wkRS.Close()
             wkJituYM = wkJituGengoName & Mid(loString(17), 2, 2) & "年" & VB6.Format(Mid(loString(17), 4, 2), "00") & "月"
 
             ' The actual month may not be after the service month, and it may not be before

@@ -169,7 +169,7 @@ Friend Class Frm_Menu
         With wkRS
             If Not .EOF Then
                 ' If request is empty or null, gbRequest keeps whatever value it already had.
-                If (Not IsDBNull(.Fields("request").Value)) Or Not (.Fields("request").Value.ToString.Trim = "") Then
+                If (Not IsDBNull(.Fields("request").Value)) AndAlso Not (.Fields("request").Value.ToString.Trim = "") Then
                     gbRequest = Trim(.Fields("request").Value)
                 End If
             End If
@@ -717,6 +717,8 @@ Friend Class Frm_Menu
             ' False means the log has not been started in this run, so the first log call deletes
             ' the previous log.
             loAErrFlg = False
+            ' ヘッダー行も数えるので、-1 から数えて明細件数にする
+            loRCnt = -1
             While EOF(5) = False
                 ' The error and warning flags are reset per line and are set by lofncStrCheck and
                 ' its log calls.
@@ -835,6 +837,10 @@ Friend Class Frm_Menu
                 wkFRFlg = False
             End While
             FileClose(5)
+            ' ヘッダーの明細件数と明細行数が違えばワーニング
+            If wkFRFlg = False And loGyoCnt <> loRCnt Then
+                Call losubErrlog(3)
+            End If
 
             ' Warnings also set loAErrFlg, so a file with only warnings still gets this message
             ' and the log is opened in Notepad.
@@ -991,7 +997,7 @@ losubFdChk_Err:
                         Call losubErrlog(2, "★★★医療機関番号の番号不正", True)
                     End If
                 ElseIf loString(0) = 3 Then
-                    If IsNumeric(Microsoft.VisualBasic.Left(loString(3), 7)) = False And IsNumeric(Microsoft.VisualBasic.Right(loString(3), 1)) = False Then
+                    If IsNumeric(Microsoft.VisualBasic.Left(loString(3), 7)) = False Or IsNumeric(Microsoft.VisualBasic.Right(loString(3), 1)) = False Then
                         loRErrFlg = True
                         Call losubErrlog(2, "施術機関番号が数値ではない")
                         Exit Sub
@@ -1036,7 +1042,7 @@ losubFdChk_Err:
                     Call losubErrlog(2, "★★★医療機関番号の番号不正")
                 End If
             ElseIf loString(0) = 4 Then
-                If IsNumeric(Microsoft.VisualBasic.Left(loString(2), 7)) = False And IsNumeric(Microsoft.VisualBasic.Right(loString(2), 1)) = False Then
+                If IsNumeric(Microsoft.VisualBasic.Left(loString(2), 7)) = False Or IsNumeric(Microsoft.VisualBasic.Right(loString(2), 1)) = False Then
                     loRErrFlg = True
                     Call losubErrlog(2, "施術機関番号が数値ではない")
                     Exit Sub
@@ -1217,7 +1223,7 @@ losubFdChk_Err:
                 Call losubErrlog(2, "割合が数値ではない")
                 Exit Sub
             ElseIf Len(loString(13)) > 1 Then
-                loWFlg = True
+                loRErrFlg = True
                 Call losubErrlog(2, "割合の文字数不正")
                 Exit Sub
             ElseIf Not (loString(13) = "1" Or loString(13) = "2" Or loString(13) = "3") Then

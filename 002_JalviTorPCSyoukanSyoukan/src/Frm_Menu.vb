@@ -169,7 +169,7 @@ Friend Class Frm_Menu
         With wkRS
             If Not .EOF Then
                 ' If request is empty or null, gbRequest keeps whatever value it already had.
-                If (Not IsDBNull(.Fields("request").Value)) Or Not (.Fields("request").Value.ToString.Trim = "") Then
+                If (Not IsDBNull(.Fields("request").Value)) AndAlso Not (.Fields("request").Value.ToString.Trim = "") Then
                     gbRequest = Trim(.Fields("request").Value)
                 End If
             End If
@@ -394,6 +394,7 @@ Friend Class Frm_Menu
                     .Edit()
                     .Fields("Ver").Value = 1.01
                     .Update()
+                    .Close()
                 End With
             End If
         End With
@@ -415,6 +416,7 @@ Friend Class Frm_Menu
                         .Edit()
                         .Fields("Ver").Value = 1.11
                         .Update()
+                        .Close()
                     End With
 
                     Exit While
@@ -441,6 +443,7 @@ Friend Class Frm_Menu
                     .Edit()
                     .Fields("Ver").Value = 1.12
                     .Update()
+                    .Close()
                 End With
             End If
         End With
@@ -633,6 +636,7 @@ Friend Class Frm_Menu
             ' not updated in this call.
             Set_EncryptionFlg()
         End If
+        RecSetting.Close()
 
     End Sub
 
@@ -650,6 +654,8 @@ Friend Class Frm_Menu
         Dim wkIdx1 As Short
         Dim wkIdx2 As Short
         Dim wkParam As String
+
+        On Error GoTo losubFdChk_Err
 
         With FolderBrowserDialog1
             .Description = "国保連合会提出用情報のチェックを行います。フォルダーを選択してください"
@@ -711,6 +717,8 @@ Friend Class Frm_Menu
             ' False means the log has not been started in this run, so the first log call deletes
             ' the previous log.
             loAErrFlg = False
+            ' ヘッダー行も数えるので、-1 から数えて明細件数にする
+            loRCnt = -1
             While EOF(5) = False
                 ' The error and warning flags are reset per line and are set by lofncStrCheck and
                 ' its log calls.
@@ -829,6 +837,10 @@ Friend Class Frm_Menu
                 wkFRFlg = False
             End While
             FileClose(5)
+            ' ヘッダーの明細件数と明細行数が違えばワーニング
+            If wkFRFlg = False And loGyoCnt <> loRCnt Then
+                Call losubErrlog(3)
+            End If
 
             ' Warnings also set loAErrFlg, so a file with only warnings still gets this message
             ' and the log is opened in Notepad.
@@ -845,6 +857,12 @@ Friend Class Frm_Menu
                 MsgBox(wkSQL, vbInformation, "エラーなし")
             End If
         End If
+        Exit Sub
+
+losubFdChk_Err:
+        ' 途中のエラーでもＣＳＶとエラーログを閉じ、次回のチェックで開けるようにしてから呼出元へ返す
+        FileClose(5, 4)
+        Throw Err.GetException()
     End Sub
 
     ''' <summary>
@@ -979,7 +997,7 @@ Friend Class Frm_Menu
                         Call losubErrlog(2, "★★★医療機関番号の番号不正", True)
                     End If
                 ElseIf loString(0) = 3 Then
-                    If IsNumeric(Microsoft.VisualBasic.Left(loString(3), 7)) = False And IsNumeric(Microsoft.VisualBasic.Right(loString(3), 1)) = False Then
+                    If IsNumeric(Microsoft.VisualBasic.Left(loString(3), 7)) = False Or IsNumeric(Microsoft.VisualBasic.Right(loString(3), 1)) = False Then
                         loRErrFlg = True
                         Call losubErrlog(2, "施術機関番号が数値ではない")
                         Exit Sub
@@ -1024,7 +1042,7 @@ Friend Class Frm_Menu
                     Call losubErrlog(2, "★★★医療機関番号の番号不正")
                 End If
             ElseIf loString(0) = 4 Then
-                If IsNumeric(Microsoft.VisualBasic.Left(loString(2), 7)) = False And IsNumeric(Microsoft.VisualBasic.Right(loString(2), 1)) = False Then
+                If IsNumeric(Microsoft.VisualBasic.Left(loString(2), 7)) = False Or IsNumeric(Microsoft.VisualBasic.Right(loString(2), 1)) = False Then
                     loRErrFlg = True
                     Call losubErrlog(2, "施術機関番号が数値ではない")
                     Exit Sub
@@ -1141,13 +1159,14 @@ Friend Class Frm_Menu
                 If Len(loString(9)) = 7 Then    '２０１１年問題　２０１２年の内容開始時に有効
                     wkSQL = ""
                     wkSQL = wkSQL & String.Format("SELECT * FROM {0} ", JigyoInfo.Instance.生年月日元号マスタ) & vbCr
-                    wkSQL = wkSQL & " WHERE code = " & Microsoft.VisualBasic.Left(loString(9), 1)
+                    wkSQL = wkSQL & " WHERE code = " & CLng(Microsoft.VisualBasic.Left(loString(9), 1))
                     wkRS = gbSess.OpenRecordset(wkSQL)
                     With wkRS
                         If Not .EOF Then
                             wkGengoName_S = .Fields("name").Value
                         End If
                     End With
+                    wkRS.Close()
                     wkYear = wkGengoName_S & Mid(loString(9), 2, 2) & "年" & VB6.Format(Mid(loString(9), 4, 2), "00") & "月"
                 Else
                 End If
@@ -1204,7 +1223,7 @@ Friend Class Frm_Menu
                 Call losubErrlog(2, "割合が数値ではない")
                 Exit Sub
             ElseIf Len(loString(13)) > 1 Then
-                loWFlg = True
+                loRErrFlg = True
                 Call losubErrlog(2, "割合の文字数不正")
                 Exit Sub
             ElseIf Not (loString(13) = "1" Or loString(13) = "2" Or loString(13) = "3") Then
@@ -1304,7 +1323,11 @@ Friend Class Frm_Menu
                 loString(17) = loString(4)
             End If
 
-            If Not Len(loString(17)) = 5 Then
+            If IsNumeric(loString(17)) = False Then
+                loRErrFlg = True
+                Call losubErrlog(2, "実診療年月が数値ではない")
+                Exit Sub
+            ElseIf Not Len(loString(17)) = 5 Then
                 loRErrFlg = True
                 Call losubErrlog(2, "実診療年月の文字数不正")
                 Exit Sub
@@ -1314,13 +1337,14 @@ Friend Class Frm_Menu
 
             wkSQL = ""
             wkSQL = wkSQL & "SELECT * FROM T_元号 " & vbCr
-            wkSQL = wkSQL & " WHERE code = " & Microsoft.VisualBasic.Left(loString(17), 1)
+            wkSQL = wkSQL & " WHERE code = " & CLng(Microsoft.VisualBasic.Left(loString(17), 1))
             wkRS = gbSess.OpenRecordset(wkSQL)
             With wkRS
                 If Not .EOF Then
                     wkJituGengoName = .Fields("name").Value
                 End If
             End With
+            wkRS.Close()
             wkJituYM = wkJituGengoName & Mid(loString(17), 2, 2) & "年" & VB6.Format(Mid(loString(17), 4, 2), "00") & "月"
 
             ' The actual month may not be after the service month, and it may not be before
@@ -1397,13 +1421,14 @@ Friend Class Frm_Menu
                 End If
             Else
                 ' This changes loString itself. Checks that continue after a log call see points
-                ' and payment truncated to integers, for example "12.7" becomes "12".
-                If loString(15) = "" Then
+                ' and payment truncated to integers, for example "12.7" becomes "12", and an empty
+                ' or non-numeric value as "0".
+                If Not IsNumeric(loString(15)) Then
                     loString(15) = "0"
                 Else
                     loString(15) = Int(loString(15))
                 End If
-                If loString(16) = "" Then
+                If Not IsNumeric(loString(16)) Then
                     loString(16) = "0"
                 Else
                     loString(16) = Int(loString(16))

@@ -173,7 +173,7 @@ Public Class EntryTests
         f.Close()
     End Sub
 
-    ' A recipient stored without an insurance type is found; an eleventh branch is named in a message instead of failing the branch list.
+    ' A recipient stored without an insurance type is found and 追加 takes it; an eleventh branch is named in a message instead of failing the branch list.
     <Fact>
     Public Sub BranchListTellsOfMoreThanTenBranches()
         OpenFreshDatabase(JigyoInfo.Enum_JigyoKubun.K03重度心障, Setting, Person, "INSERT INTO T_データ SELECT '6','123456782','2024-07-01 00:00:00',e,1000,3000,'2024-08-01 00:00:00',1,'06130017',1,3,10,'12',NULL" &
@@ -183,11 +183,11 @@ Public Class EntryTests
                                  f = OpenEntry("123456782")
                                  Refer(f, Sub(s)
                                               shown = Enumerable.Range(0, 10).Count(Function(i) s.Txt_edaban(i).Visible)
-                                              s.Close()
+                                              s.Cmd_tuika.PerformClick()
                                           End Sub)
                              End Sub)
         Assert.Equal({"枝番が１０を超えています。"}, seen)
-        Assert.Equal(10, shown)
+        Assert.Equal({"10", "12"}, {shown.ToString(), f.Txt_Eda.Text})
         f.Close()
     End Sub
 End Class

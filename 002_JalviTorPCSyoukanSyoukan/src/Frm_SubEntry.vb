@@ -105,13 +105,13 @@ Partial Friend Class Frm_SubEntry
                     Frm_Entry.Txt_BD_D.Text = ""
                 End If
 
-                ydataset = Trim(.Fields("n_insurance").Value)
+                ydataset = Trim(IIf(IsDBNull(.Fields("n_insurance").Value), "", .Fields("n_insurance").Value))
 
 
-                ' Only the first item whose ItemData matches is selected. If nothing matches, the
-                ' combo keeps its previous selection.
+                ' Only the first item whose ItemData matches is selected. If nothing matches, or
+                ' the value is Null or blank, the combo keeps its previous selection.
                 For no = 0 To Frm_Entry.Cbo_Insurance.Items.Count - 1
-                    If VB6.GetItemData(Frm_Entry.Cbo_Insurance, no) = ydataset Then
+                    If ydataset <> "" AndAlso VB6.GetItemData(Frm_Entry.Cbo_Insurance, no) = ydataset Then
                         Frm_Entry.Cbo_Insurance.SelectedIndex = no
                         Exit For
                     End If

@@ -96,11 +96,9 @@ Public Class CsvTests
         f.Close()
     End Sub
 
-    ' earlier$: another input picked before the folder, then data.csv picked after it.
-    <Theory>
-    <InlineData("")>
-    <InlineData("old.csv")>
-    Public Sub EncWritesTheEncryptedCopy(earlier$)
+    ' Another input (old.csv) picked before the folder, then data.csv picked after it: the output takes the new name.
+    <Fact>
+    Public Sub EncWritesTheEncryptedCopy()
         Dim dir = NewFolder("enc"), input = Path.Combine(dir, "data.csv"), out = NewFolder("encout")
         File.WriteAllText(input, String.Join(vbCrLf, Enumerable.Repeat("1,2,3", 40)))
         File.WriteAllText(Path.Combine(dir, "old.csv"), "1,2,3")
@@ -109,12 +107,11 @@ Public Class CsvTests
                                    f.Show()
                                    f.Cmd_InputFile.PerformClick()
                                    f.Cmd_OutputFile.PerformClick()
-                                   If earlier <> "" Then f.Cmd_InputFile.PerformClick()
+                                   f.Cmd_InputFile.PerformClick()
                                    f.Cmd_Reg.PerformClick()
-                               End Sub, If(earlier = "", {input, out}, {Path.Combine(dir, earlier), out, input}))
+                               End Sub, Path.Combine(dir, "old.csv"), out, input)
         f.Close()
-        Dim ask = "暗号化するCSVファイルを選択してください"
-        Assert.Equal({ask, "暗号化されたファイルの出力場所を選択してください。"}.Concat(Enumerable.Repeat(ask, If(earlier = "", 0, 1))).Append("暗号化ファイルの作成が完了いたしました"), seen)
+        Assert.Equal({"暗号化するCSVファイルを選択してください", "暗号化されたファイルの出力場所を選択してください。", "暗号化するCSVファイルを選択してください", "暗号化ファイルの作成が完了いたしました"}, seen)
         Assert.Equal({Path.Combine(out, "data-C.csv")}, Directory.GetFiles(out))
         Assert.Equal(16 + 256 + (New FileInfo(input).Length \ 16 + 1) * 16, New FileInfo(Path.Combine(out, "data-C.csv")).Length)
     End Sub

@@ -38,12 +38,12 @@ Public Class EntryTests
         For i = 0 To 6 : Key(f, c(i), v(i)) : Next
     End Sub
 
-    ' 参照: acts on the branch list once it is shown (from the timer, inside its modal loop).
+    ' 参照: acts on the branch list once it is shown and no message box of its Load is open (from the timer, inside its modal loop).
     Private Shared Sub Refer(f As Frm_Entry, act As Action(Of Frm_SubEntry))
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
                                Dim s = Application.OpenForms.OfType(Of Frm_SubEntry).FirstOrDefault()
-                               If s Is Nothing OrElse Not s.Visible Then Return
+                               If s Is Nothing OrElse Not s.Visible OrElse Application.OpenForms.Cast(Of Form).Any(Function(m) m.GetType().Name = "MessageBoxForm") Then Return
                                t.Stop()
                                act(s)
                            End Sub

@@ -1,5 +1,5 @@
 ' Stand-in for AdvanceSoftware.VBReport.Web, the web flavour of the commercial report engine that
-' XlsReport (001) wraps. It shares the desktop classes' code.
+' XlsReport (GARTENIX.PC.Common.VBPrint10) wraps. It shares the desktop classes' code.
 Namespace AdvanceSoftware.VBReport.Web
 	Public Class WebCellReport
 		Inherits VBReport.CellReport

@@ -1,4 +1,4 @@
-' Stand-in for AdvanceSoftware.VBReport, the commercial Excel report engine that XlsReport (001) wraps.
+' Stand-in for AdvanceSoftware.VBReport, the commercial Excel report engine that XlsReport (GARTENIX.PC.Common.VBPrint10) wraps.
 ' Only what XlsReport calls; the template is filled with ClosedXML, one worksheet per page.
 Imports ClosedXML.Excel
 

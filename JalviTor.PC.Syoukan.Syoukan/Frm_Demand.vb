@@ -39,9 +39,9 @@ Friend Class Frm_Demand
 			msg = ""
 			msg = msg & String.Format("請求月が、{0}のものは入力できません。　", JigyoInfo.Instance.請求月チェック文字列) & vbCr
 			MsgBox(msg, MsgBoxStyle.Critical, "確認")
-			' OLE color &HFF is red; this marks both boxes as being in error.
-			Txt_Year.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
-			Txt_Month.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+			' COM_RED marks both boxes as being in error.
+			Txt_Year.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
+			Txt_Month.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
 			Txt_Year.Focus()
 			Exit Sub
 		End If
@@ -316,7 +316,7 @@ RET_ERR:
 		If IsDBNull(Txt_Year.Text) = True Or Trim(Txt_Year.Text) = "" Then
 			Call lofncComMessageArray("ERR01", szMsgAry, False, "年", "")
 			Call losubCheckFirstErr(typ_FirstErr, Txt_Year, "ERR01", "年", "")
-			Txt_Year.BackColor = System.Drawing.ColorTranslator.FromOle(255)
+			Txt_Year.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
 			iErrFlg = 1
 		Else
 			Call losubEntRepaint(Me, Txt_Year)
@@ -326,7 +326,7 @@ RET_ERR:
 		If IsDBNull(Txt_Month.Text) = True Or Trim(Txt_Month.Text) = "" Then
 			Call lofncComMessageArray("ERR01", szMsgAry, False, "月", "")
 			Call losubCheckFirstErr(typ_FirstErr, Txt_Month, "ERR01", "月", "")
-			Txt_Month.BackColor = System.Drawing.ColorTranslator.FromOle(255)
+			Txt_Month.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
 			iErrFlg = 1
 			' This skips the 1 to 12 check, because an empty month cannot be compared with a
 			' number.
@@ -339,7 +339,7 @@ RET_ERR:
 		If Trim(Txt_Month.Text) > 12 Or Trim(Txt_Month.Text) = 0 Then
 			Call lofncComMessageArray("ERR02", szMsgAry, False, "月", "")
 			Call losubCheckFirstErr(typ_FirstErr, Txt_Month, "ERR02", "月", "")
-			Txt_Month.BackColor = System.Drawing.ColorTranslator.FromOle(255)
+			Txt_Month.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
 			iErrFlg = 1
 		Else
 			Call losubEntRepaint(Me, Txt_Month)
@@ -360,8 +360,8 @@ JMP_ERR:
 			If WarekiNumberStringToDateTimeNullable(wkRequestStr).HasValue = False Then
 				Call lofncComMessageArray("ERR02", szMsgAry, False, "請求月", "")
 				Call losubCheckFirstErr(typ_FirstErr, Txt_Year, "ERR02", "請求月", "")
-				Txt_Year.BackColor = System.Drawing.ColorTranslator.FromOle(255)
-				Txt_Month.BackColor = System.Drawing.ColorTranslator.FromOle(255)
+				Txt_Year.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
+				Txt_Month.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
 				iErrFlg = 1
 			Else
 				Call losubEntRepaint(Me, Txt_Year)

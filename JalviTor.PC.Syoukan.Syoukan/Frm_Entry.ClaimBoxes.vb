@@ -150,10 +150,10 @@ EventExitSub:
         Dim KeyAscii As Short = CShort(Asc(eventArgs.KeyChar))
         ' KeyCode : BS ? 
         Select Case KeyAscii
-            Case 8
+            Case System.Windows.Forms.Keys.Back
                 ' 何もしない
                 ' KeyCode : Return ?
-            Case 13
+            Case System.Windows.Forms.Keys.Return
                 ' Enter is swallowed by setting it to 0 and marking it Handled.
                 KeyAscii = 0
                 ' KeyCode : 数字のみ ?
@@ -186,10 +186,10 @@ EventExitSub:
         Dim KeyAscii As Short = CShort(Asc(eventArgs.KeyChar))
         ' KeyCode : BS ? 
         Select Case KeyAscii
-            Case 8
+            Case System.Windows.Forms.Keys.Back
                 ' 何もしない
                 ' KeyCode : Return ?
-            Case 13
+            Case System.Windows.Forms.Keys.Return
                 KeyAscii = 0
         End Select
         eventArgs.KeyChar = Chr(KeyAscii)
@@ -233,10 +233,10 @@ EventExitSub:
         Dim Ret As Short
         ' KeyCode : BS ? 
         Select Case KeyAscii
-            Case 8
+            Case System.Windows.Forms.Keys.Back
                 ' 何もしない
                 ' KeyCode : Return ?
-            Case 13
+            Case System.Windows.Forms.Keys.Return
                 KeyAscii = 0
                 ' KeyCode : 数字のみ ?
             Case Else
@@ -278,10 +278,10 @@ EventExitSub:
         Dim KeyAscii As Short = CShort(Asc(eventArgs.KeyChar))
         ' KeyCode : BS ? 
         Select Case KeyAscii
-            Case 8
+            Case System.Windows.Forms.Keys.Back
                 ' 何もしない
                 ' KeyCode : Return ?
-            Case 13
+            Case System.Windows.Forms.Keys.Return
                 KeyAscii = 0
                 ' KeyCode : 数字のみ ?
             Case Else
@@ -319,10 +319,10 @@ EventExitSub:
         Dim KeyAscii As Short = CShort(Asc(eventArgs.KeyChar))
         ' KeyCode : BS ? 
         Select Case KeyAscii
-            Case 8
+            Case System.Windows.Forms.Keys.Back
                 ' 何もしない
                 ' KeyCode : Return ?
-            Case 13
+            Case System.Windows.Forms.Keys.Return
                 KeyAscii = 0
                 ' KeyCode : 数字のみ ?
             Case Else
@@ -387,10 +387,10 @@ EventExitSub:
         Dim KeyAscii As Short = CShort(Asc(eventArgs.KeyChar))
         ' KeyCode : BS ? 
         Select Case KeyAscii
-            Case 8
+            Case System.Windows.Forms.Keys.Back
                 ' 何もしない
                 ' KeyCode : Return ?
-            Case 13
+            Case System.Windows.Forms.Keys.Return
                 KeyAscii = 0
                 ' KeyCode : 数字のみ ?
             Case Else
@@ -438,7 +438,7 @@ EventExitSub:
         Dim KeyAscii As Short = CShort(Asc(eventArgs.KeyChar))
         ' KeyCode : BS ? 
         Select Case KeyAscii
-            Case 8
+            Case System.Windows.Forms.Keys.Back
                 ' 何もしない
                 ' KeyCode : 数字のみ ?
             Case Else
@@ -526,10 +526,10 @@ EventExitSub:
         Dim Ret As Short
         ' KeyCode : BS ? 
         Select Case KeyAscii
-            Case 8
+            Case System.Windows.Forms.Keys.Back
                 ' 何もしない
                 ' KeyCode : Return ?
-            Case 13
+            Case System.Windows.Forms.Keys.Return
                 KeyAscii = 0
                 ' KeyCode : 数字のみ ?
             Case Else

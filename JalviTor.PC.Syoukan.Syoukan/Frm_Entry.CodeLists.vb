@@ -134,8 +134,8 @@ Partial Friend Class Frm_Entry
 		Select Case KeyAscii
 			' Only digits and backspace get through; Enter is swallowed by setting KeyChar to
 			' Chr(0) and Handled.
-			Case 8, 13
-				If KeyAscii = 13 Then KeyAscii = 0
+			Case System.Windows.Forms.Keys.Back, System.Windows.Forms.Keys.Return
+				If KeyAscii = System.Windows.Forms.Keys.Return Then KeyAscii = 0
 			Case Else
 				If Not Chr(KeyAscii) Like "[0-9]" Then KeyAscii = 0
 		End Select

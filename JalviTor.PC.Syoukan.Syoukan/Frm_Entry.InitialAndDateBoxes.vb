@@ -204,14 +204,14 @@ Partial Friend Class Frm_Entry
     Private Sub Txt_BD_D_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Txt_BD_D.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
         ' Backspace passes through unchanged so digits can still be deleted.
-        If KeyAscii = 8 Then
+        If KeyAscii = System.Windows.Forms.Keys.Back Then
             'BackSpaceはスルー
             eventArgs.KeyChar = Chr(KeyAscii)
             If KeyAscii = 0 Then
                 eventArgs.Handled = True
             End If
             Exit Sub
-        ElseIf KeyAscii = 13 Then
+        ElseIf KeyAscii = System.Windows.Forms.Keys.Return Then
             'EnterはTABへ置き換え
             KeyAscii = 0
             eventArgs.KeyChar = Chr(KeyAscii)
@@ -252,14 +252,14 @@ Partial Friend Class Frm_Entry
 
     Private Sub Txt_BD_M_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Txt_BD_M.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
-        If KeyAscii = 8 Then
+        If KeyAscii = System.Windows.Forms.Keys.Back Then
             'BackSpaceはスルー
             eventArgs.KeyChar = Chr(KeyAscii)
             If KeyAscii = 0 Then
                 eventArgs.Handled = True
             End If
             Exit Sub
-        ElseIf KeyAscii = 13 Then
+        ElseIf KeyAscii = System.Windows.Forms.Keys.Return Then
             'EnterはTABへ置き換え
             KeyAscii = 0
             eventArgs.KeyChar = Chr(KeyAscii)
@@ -296,14 +296,14 @@ Partial Friend Class Frm_Entry
 
     Private Sub Txt_BD_Y_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Txt_BD_Y.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
-        If KeyAscii = 8 Then
+        If KeyAscii = System.Windows.Forms.Keys.Back Then
             'BackSpaceはスルー
             eventArgs.KeyChar = Chr(KeyAscii)
             If KeyAscii = 0 Then
                 eventArgs.Handled = True
             End If
             Exit Sub
-        ElseIf KeyAscii = 13 Then
+        ElseIf KeyAscii = System.Windows.Forms.Keys.Return Then
             'EnterはTABへ置き換え
             KeyAscii = 0
             eventArgs.KeyChar = Chr(KeyAscii)
@@ -330,14 +330,14 @@ Partial Friend Class Frm_Entry
 
     Private Sub Txt_City_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Txt_City.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
-        If KeyAscii = 8 Then
+        If KeyAscii = System.Windows.Forms.Keys.Back Then
             'BackSpaceはスルー
             eventArgs.KeyChar = Chr(KeyAscii)
             If KeyAscii = 0 Then
                 eventArgs.Handled = True
             End If
             Exit Sub
-        ElseIf KeyAscii = 13 Then
+        ElseIf KeyAscii = System.Windows.Forms.Keys.Return Then
             'EnterはTABへ置き換え
             KeyAscii = 0
             eventArgs.KeyChar = Chr(KeyAscii)
@@ -379,14 +379,14 @@ Partial Friend Class Frm_Entry
 
     Private Sub Txt_Diagonosis_M_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Txt_Diagonosis_M.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
-        If KeyAscii = 8 Then
+        If KeyAscii = System.Windows.Forms.Keys.Back Then
             'BackSpaceはスルー
             eventArgs.KeyChar = Chr(KeyAscii)
             If KeyAscii = 0 Then
                 eventArgs.Handled = True
             End If
             Exit Sub
-        ElseIf KeyAscii = 13 Then
+        ElseIf KeyAscii = System.Windows.Forms.Keys.Return Then
             'EnterはTABへ置き換え
             KeyAscii = 0
             eventArgs.KeyChar = Chr(KeyAscii)
@@ -563,14 +563,14 @@ EventExitSub:
 
     Private Sub Txt_Diagonosis_Y_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Txt_Diagonosis_Y.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
-        If KeyAscii = 8 Then
+        If KeyAscii = System.Windows.Forms.Keys.Back Then
             'BackSpaceはスルー
             eventArgs.KeyChar = Chr(KeyAscii)
             If KeyAscii = 0 Then
                 eventArgs.Handled = True
             End If
             Exit Sub
-        ElseIf KeyAscii = 13 Then
+        ElseIf KeyAscii = System.Windows.Forms.Keys.Return Then
             'EnterはTABへ置き換え
             KeyAscii = 0
             eventArgs.KeyChar = Chr(KeyAscii)

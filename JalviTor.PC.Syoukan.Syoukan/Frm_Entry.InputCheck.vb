@@ -57,8 +57,7 @@ Partial Friend Class Frm_Entry
 
             Call lofncComMessageArray("ERR01", szMsgAry, False, "氏名", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_Name, "ERR01", "氏名", "")
-            ' OLE colours are stored as BGR, so &HFF is pure red.
-            Txt_Name.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_Name.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_Name)                      'タグ有
@@ -72,7 +71,7 @@ Partial Friend Class Frm_Entry
         If (IsDBNull(Txt_BD_Y.Text) OrElse Trim(Txt_BD_Y.Text) = "") Then
             Call lofncComMessageArray("ERR01", szMsgAry, False, "生年月日(年)", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_BD_Y, "ERR01", "生年月日(年)", "")
-            Txt_BD_Y.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_BD_Y.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
             ' bErrFlg gates the later date checks, so a conversion is tried only when year, month
             ' and day are all present.
@@ -83,7 +82,7 @@ Partial Friend Class Frm_Entry
         If (IsDBNull(Txt_BD_M.Text) OrElse Trim(Txt_BD_M.Text) = "") Then
             Call lofncComMessageArray("ERR01", szMsgAry, False, "生年月日(月)", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_BD_M, "ERR01", "生年月日(月)", "")
-            Txt_BD_M.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_BD_M.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
             bErrFlg = True
         Else
@@ -92,7 +91,7 @@ Partial Friend Class Frm_Entry
         If (IsDBNull(Txt_BD_D.Text) OrElse Trim(Txt_BD_D.Text) = "") Then
             Call lofncComMessageArray("ERR01", szMsgAry, False, "生年月日(日)", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_BD_D, "ERR01", "生年月日(日)", "")
-            Txt_BD_D.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_BD_D.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
             bErrFlg = True
         Else
@@ -108,9 +107,9 @@ Partial Friend Class Frm_Entry
             If (WarekiKanjiggyyMMddToDateTime(szBirthday) = Date.MinValue) Then
                 Call lofncComMessageArray("ERR02", szMsgAry, False, "生年月日", "")
                 Call losubCheckFirstErr(typ_FirstErr, Txt_BD_Y, "ERR02", "生年月日", "")
-                Txt_BD_Y.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
-                Txt_BD_M.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
-                Txt_BD_D.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                Txt_BD_Y.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
+                Txt_BD_M.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
+                Txt_BD_D.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                 iErrFlg = 1
                 ' An unconvertible birthday blocks the range checks below, which would otherwise
                 ' compare against Date.MinValue.
@@ -129,9 +128,9 @@ Partial Friend Class Frm_Entry
             If (WarekiKanjiggyyMMddToDateTime(szBirthday) >= WarekiKanjiggyyMMddToDateTime(Txt_Request.Text & "01日").AddMonths(1)) Then
                 Call lofncComMessageArray("ERR03", szMsgAry, False, "生年月日", "")
                 Call losubCheckFirstErr(typ_FirstErr, Txt_BD_Y, "ERR03", "生年月日", "")
-                Txt_BD_Y.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
-                Txt_BD_M.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
-                Txt_BD_D.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                Txt_BD_Y.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
+                Txt_BD_M.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
+                Txt_BD_D.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                 iErrFlg = 1
             Else
                 Call losubEntRepaint(Me, Txt_BD_Y)
@@ -150,9 +149,9 @@ Partial Friend Class Frm_Entry
             If Not WarekiKanjiggyyMMddToDateTime(szDiagonosis & "01日").AddMonths(1) > WarekiKanjiggyyMMddToDateTime(szBirthday) Then
                 Call lofncComMessageArray("ERR06", szMsgAry, False, "", "")
                 Call losubCheckFirstErr(typ_FirstErr, Txt_BD_Y, "ERR06", "", "")
-                Txt_BD_Y.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
-                Txt_BD_M.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
-                Txt_BD_D.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                Txt_BD_Y.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
+                Txt_BD_M.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
+                Txt_BD_D.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                 iErrFlg = 1
             Else
                 Call losubEntRepaint(Me, Txt_BD_Y)
@@ -168,7 +167,7 @@ Partial Friend Class Frm_Entry
 
             Call lofncComMessageArray("ERR01", szMsgAry, False, "保険", "")
             Call losubCheckFirstErr(typ_FirstErr, Cbo_Insurance, "ERR01", "保険", "")
-            Cbo_Insurance.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Cbo_Insurance.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Cbo_Insurance)    'タグ有
@@ -181,7 +180,7 @@ Partial Friend Class Frm_Entry
 
             Call lofncComMessageArray("ERR01", szMsgAry, False, "保険者番号", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_InsuranceNo, "ERR01", "保険者番号", "")
-            Txt_InsuranceNo.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_InsuranceNo.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_InsuranceNo)    'タグ有
@@ -194,7 +193,7 @@ Partial Friend Class Frm_Entry
 
             Call lofncComMessageArray("ERR01", szMsgAry, False, "割合", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_Rate, "ERR01", "割合", "")
-            Txt_Rate.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_Rate.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_Rate)    'タグ有
@@ -208,12 +207,12 @@ Partial Friend Class Frm_Entry
 
             Call lofncComMessageArray("ERR01", szMsgAry, False, Lbl_Mark.Text, "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_Total, "ERR01", Lbl_Mark.Text, "")
-            Txt_Total.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_Total.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
-        ElseIf CDec(Txt_Total.Text) > CDbl("2,147,483,647") Then 'Integer.Max
+        ElseIf CDec(Txt_Total.Text) > CDbl(Integer.MaxValue) Then
             Call lofncComMessageArray("ERR05", szMsgAry, False, Lbl_Mark.Text, "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_Total, "ERR05", Lbl_Mark.Text, "")
-            Txt_Total.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_Total.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_Total)    'タグ有
@@ -226,7 +225,7 @@ Partial Friend Class Frm_Entry
 
             Call lofncComMessageArray("ERR01", szMsgAry, False, "自己負担支払額", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_Payment, "ERR01", "自己負担支払額", "")
-            Txt_Payment.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_Payment.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_Payment)           'タグ有
@@ -243,7 +242,7 @@ Partial Friend Class Frm_Entry
         If Len(Txt_PublicPay1.Text) >= 3 Then
             Call lofncComMessageArray("ERR01", szMsgAry, False, "公費1", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_PublicPay1, "ERR01", "公費1", "")
-            Txt_PublicPay1.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_PublicPay1.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_PublicPay1)
@@ -253,7 +252,7 @@ Partial Friend Class Frm_Entry
         If (Not IsDBNull(Txt_PublicPay1.Text)) And (Txt_PublicPay1.Text <> "") And (Not IsNumeric(Txt_PublicPay1.Text)) Then
             Call lofncComMessageArray("ERR02", szMsgAry, False, "公費1", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_PublicPay1, "ERR02", "公費1", "")
-            Txt_PublicPay1.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_PublicPay1.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_PublicPay1)
@@ -268,7 +267,7 @@ Partial Friend Class Frm_Entry
         If Len(Txt_PublicPay2.Text) >= 3 Then
             Call lofncComMessageArray("ERR02", szMsgAry, False, "公費2", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_PublicPay2, "ERR02", "公費2", "")
-            Txt_PublicPay2.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_PublicPay2.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_PublicPay2)
@@ -278,7 +277,7 @@ Partial Friend Class Frm_Entry
         If (Not IsDBNull(Txt_PublicPay2.Text)) And (Txt_PublicPay2.Text <> "") And (Not IsNumeric(Txt_PublicPay2.Text)) Then
             Call lofncComMessageArray("ERR02", szMsgAry, False, "公費2", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_PublicPay2, "ERR02", "公費2", "")
-            Txt_PublicPay2.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_PublicPay2.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_PublicPay2)
@@ -289,8 +288,8 @@ Partial Friend Class Frm_Entry
         If ((IsDBNull(Txt_PublicPay1.Text) OrElse Txt_PublicPay1.Text = "")) And ((Not IsDBNull(Txt_PublicPay2.Text)) And (Txt_PublicPay2.Text <> "")) Then
             Call lofncComMessageArray("ERR02", szMsgAry, False, "公費2", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_PublicPay2, "ERR02", "公費2", "")
-            Txt_PublicPay1.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
-            Txt_PublicPay2.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_PublicPay1.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
+            Txt_PublicPay2.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_PublicPay2)
@@ -329,9 +328,9 @@ Partial Friend Class Frm_Entry
                     szMsg = szMsg & "登録してもよろしいですか？" & Chr(13)
 
                     szResult = MsgBox(szMsg, MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "入力チェック")
-                    ' MsgBox returns 7 for No. No focuses the field and returns False; Yes moves
+                    ' No focuses the field and returns False; Yes moves
                     ' on to the next warning.
-                    If szResult = CStr(7) Then Txt_InsuranceNo.Focus() : GoTo LoRtn
+                    If szResult = CStr(MsgBoxResult.No) Then Txt_InsuranceNo.Focus() : GoTo LoRtn
                 End If
             End If
 
@@ -351,7 +350,7 @@ Partial Friend Class Frm_Entry
                     szMsg = szMsg & "登録してもよろしいですか？" & Chr(13)
 
                     szResult = MsgBox(szMsg, MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "入力チェック")
-                    If szResult = CStr(7) Then Txt_Total.Focus() : Data_Onm.Close() : GoTo LoRtn
+                    If szResult = CStr(MsgBoxResult.No) Then Txt_Total.Focus() : Data_Onm.Close() : GoTo LoRtn
                 End If
             Else
                 ' Here Txt_Total is an amount, so it skips the ×10: 10,000 at rate 3 gives 3,000.
@@ -363,7 +362,7 @@ Partial Friend Class Frm_Entry
                     szMsg = szMsg & "登録してもよろしいですか？" & Chr(13)
 
                     szResult = MsgBox(szMsg, MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "入力チェック")
-                    If szResult = CStr(7) Then Txt_Total.Focus() : Data_Onm.Close() : GoTo LoRtn
+                    If szResult = CStr(MsgBoxResult.No) Then Txt_Total.Focus() : Data_Onm.Close() : GoTo LoRtn
                 End If
             End If
 
@@ -409,7 +408,7 @@ Partial Friend Class Frm_Entry
                         szResult = MsgBox(szMsg, MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "入力チェック")
                         ' Both recordsets are closed here because LoRtn skips the closes further
                         ' down.
-                        If szResult = CStr(7) Then
+                        If szResult = CStr(MsgBoxResult.No) Then
                             Cmd_Link.Focus()
                             rsCount.Close()
                             rsCount = Nothing

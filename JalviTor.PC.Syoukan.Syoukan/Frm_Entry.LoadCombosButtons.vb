@@ -115,8 +115,8 @@ Partial Friend Class Frm_Entry
                 tmpM2 = tmpM2 & "請求月より37ヶ月以上過去の年月が入力されていますが、" & Chr(13)
                 tmpM2 = tmpM2 & "登録してもよろしいですか？" & Chr(13)
                 tmpAns = MsgBox(tmpM2, MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "入力チェック")
-                ' 7 is the No answer of a Yes/No message box. Only No stops here.
-                If tmpAns = 7 Then
+                ' Only No stops here.
+                If tmpAns = MsgBoxResult.No Then
                     Txt_Diagonosis_Y.Focus()
                     loDay = True
                     Exit Sub
@@ -158,9 +158,8 @@ Partial Friend Class Frm_Entry
         make_msg = make_msg & "表示されているデータをキャンセルします。" & Chr(13)
         make_msg = make_msg & "よろしいですか？" & Chr(13)
 
-        ' 36 is Yes/No with a question icon, and 7 is the No answer.
-        tmpM = MsgBox(make_msg, 36, "キャンセル確認")
-        If tmpM = 7 Then
+        tmpM = MsgBox(make_msg, MsgBoxStyle.YesNo + MsgBoxStyle.Question, "キャンセル確認")
+        If tmpM = MsgBoxResult.No Then
             Exit Sub
         End If
 
@@ -196,8 +195,8 @@ Partial Friend Class Frm_Entry
         make_msg = make_msg & "よろしいですか？" & Chr(13)
 
 
-        tmp = MsgBox(make_msg, 36, "削除確認")
-        If tmp = 7 Then
+        tmp = MsgBox(make_msg, MsgBoxStyle.YesNo + MsgBoxStyle.Question, "削除確認")
+        If tmp = MsgBoxResult.No Then
             Exit Sub
         End If
 
@@ -285,8 +284,8 @@ Label1:
         make_msg = make_msg & "データを登録します。" & Chr(13)
         make_msg = make_msg & "よろしいですか？" & Chr(13)
 
-        tmpM = MsgBox(make_msg, 36, "登録確認")
-        If tmpM = 7 Then
+        tmpM = MsgBox(make_msg, MsgBoxStyle.YesNo + MsgBoxStyle.Question, "登録確認")
+        If tmpM = MsgBoxResult.No Then
             Exit Sub
         End If
 

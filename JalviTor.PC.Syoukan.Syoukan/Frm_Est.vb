@@ -921,9 +921,9 @@ ErrHandle:
 
             Call lofncComMessageArray("ERR01", szMsgAry, False, "機関種別", "")
             Call losubCheckFirstErr(typ_FirstErr, Cbo_Type, "ERR01", "機関種別", "")
-            ' &HFF is red in OLE colour order and marks the field in error; losubEntRepaint is
+            ' COM_RED marks the field in error; losubEntRepaint is
             ' called when the field passes.
-            Cbo_Type.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Cbo_Type.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             Cbo_Type.Focus()
             iErrFlg = 1
         Else
@@ -950,7 +950,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "県区分", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No_Pref, "ERR01", "県区分", "")
                     Txt_No_Pref.Focus()
-                    Txt_No_Pref.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No_Pref.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No_Pref)
@@ -962,7 +962,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "点数区分", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No_Mark, "ERR01", "点数区分", "")
                     Txt_No_Mark.Focus()
-                    Txt_No_Mark.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No_Mark.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No_Mark)
@@ -974,7 +974,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "機関番号", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No, "ERR01", "機関番号", "")
                     Txt_No.Focus()
-                    Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No)
@@ -987,7 +987,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "機関番号", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No, "ERR01", "機関番号", "")
                     Txt_No.Focus()
-                    Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No)
@@ -999,7 +999,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "枝番号", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No_Eda, "ERR01", "枝番号", "")
                     Txt_No_Eda.Focus()
-                    Txt_No_Eda.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No_Eda.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No_Eda)
@@ -1013,7 +1013,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "県区分", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No_Pref, "ERR01", "県区分", "")
                     Txt_No_Pref.Focus()
-                    Txt_No_Pref.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No_Pref.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No_Pref)
@@ -1036,7 +1036,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "点数区分", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No_Mark, "ERR01", "点数区分", "")
                     Txt_No_Mark.Focus()
-                    Txt_No_Mark.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No_Mark.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No_Mark)
@@ -1048,7 +1048,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "機関番号", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No, "ERR01", "機関番号", "")
                     Txt_No.Focus()
-                    Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No)
@@ -1061,7 +1061,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "県区分", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No_Pref, "ERR01", "県区分", "")
                     Txt_No_Pref.Focus()
-                    Txt_No_Pref.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No_Pref.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No_Pref)
@@ -1084,7 +1084,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "点数区分", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No_Mark, "ERR01", "点数区分", "")
                     Txt_No_Mark.Focus()
-                    Txt_No_Mark.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No_Mark.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No_Mark)
@@ -1096,7 +1096,7 @@ ErrHandle:
                     Call lofncComMessageArray("ERR01", szMsgAry, False, "機関番号", "")
                     Call losubCheckFirstErr(typ_FirstErr, Txt_No, "ERR01", "機関番号", "")
                     Txt_No.Focus()
-                    Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+                    Txt_No.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
                     iErrFlg = 1
                 Else
                     Call losubEntRepaint(Me, Txt_No)
@@ -1110,7 +1110,7 @@ ErrHandle:
             Call lofncComMessageArray("ERR01", szMsgAry, False, "名称", "")
             Call losubCheckFirstErr(typ_FirstErr, Txt_Name, "ERR01", "名称", "")
             Txt_Name.Focus()
-            Txt_Name.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Txt_Name.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             iErrFlg = 1
         Else
             Call losubEntRepaint(Me, Txt_Name)
@@ -1121,7 +1121,7 @@ ErrHandle:
 
             Call lofncComMessageArray("ERR01", szMsgAry, False, "保険種別", "")
             Call losubCheckFirstErr(typ_FirstErr, Cbo_Insurance, "ERR01", "保険種別", "")
-            Cbo_Insurance.BackColor = System.Drawing.ColorTranslator.FromOle(&HFF)
+            Cbo_Insurance.BackColor = System.Drawing.ColorTranslator.FromOle(COM_RED)
             Cbo_Insurance.Focus()
             iErrFlg = 1
         Else

@@ -533,7 +533,7 @@ errhandle:
         Exit Function
 
 errhandle:
-        lofncComMessageArray = 1
+        lofncComMessageArray = COM_ERR
     End Function
 
     '*******************************************************************************
@@ -614,45 +614,45 @@ errhandle:
         Select Case szMsgID                                            ' //構造体
             Case "ERR01"
                 typMsg.szMsgID = "ERR01"
-                typMsg.iBtn = 0
-                typMsg.iIcon = 16
-                typMsg.iFocus = 0
-                typMsg.iModal = 4096
+                typMsg.iBtn = MsgBoxStyle.OkOnly
+                typMsg.iIcon = MsgBoxStyle.Critical
+                typMsg.iFocus = MsgBoxStyle.DefaultButton1
+                typMsg.iModal = MsgBoxStyle.SystemModal
                 typMsg.szBaseMsg = "%sは必ず入力してください。　"
             Case "ERR02"
                 typMsg.szMsgID = "ERR02"
-                typMsg.iBtn = 0
-                typMsg.iIcon = 16
-                typMsg.iFocus = 0
-                typMsg.iModal = 4096
+                typMsg.iBtn = MsgBoxStyle.OkOnly
+                typMsg.iIcon = MsgBoxStyle.Critical
+                typMsg.iFocus = MsgBoxStyle.DefaultButton1
+                typMsg.iModal = MsgBoxStyle.SystemModal
                 typMsg.szBaseMsg = "%sの入力に誤りがあります。　"
             Case "ERR03"
                 typMsg.szMsgID = "ERR03"
-                typMsg.iBtn = 0
-                typMsg.iIcon = 16
-                typMsg.iFocus = 0
-                typMsg.iModal = 4096
+                typMsg.iBtn = MsgBoxStyle.OkOnly
+                typMsg.iIcon = MsgBoxStyle.Critical
+                typMsg.iFocus = MsgBoxStyle.DefaultButton1
+                typMsg.iModal = MsgBoxStyle.SystemModal
                 typMsg.szBaseMsg = "%sに請求月より未来の年月が入力されています。　"
             Case "ERR04"
                 typMsg.szMsgID = "ERR04"
-                typMsg.iBtn = 0
-                typMsg.iIcon = 16
-                typMsg.iFocus = 0
-                typMsg.iModal = 4096
+                typMsg.iBtn = MsgBoxStyle.OkOnly
+                typMsg.iIcon = MsgBoxStyle.Critical
+                typMsg.iFocus = MsgBoxStyle.DefaultButton1
+                typMsg.iModal = MsgBoxStyle.SystemModal
                 typMsg.szBaseMsg = "請求月にシステム日付より未来の年月が入力されています。　"
             Case "ERR05"
                 typMsg.szMsgID = "ERR05"
-                typMsg.iBtn = 0
-                typMsg.iIcon = 16
-                typMsg.iFocus = 0
-                typMsg.iModal = 4096
+                typMsg.iBtn = MsgBoxStyle.OkOnly
+                typMsg.iIcon = MsgBoxStyle.Critical
+                typMsg.iFocus = MsgBoxStyle.DefaultButton1
+                typMsg.iModal = MsgBoxStyle.SystemModal
                 typMsg.szBaseMsg = "%sの値が最大値を超えています。　"
             Case "ERR06"
                 typMsg.szMsgID = "ERR06"
-                typMsg.iBtn = 0
-                typMsg.iIcon = 16
-                typMsg.iFocus = 0
-                typMsg.iModal = 4096
+                typMsg.iBtn = MsgBoxStyle.OkOnly
+                typMsg.iIcon = MsgBoxStyle.Critical
+                typMsg.iFocus = MsgBoxStyle.DefaultButton1
+                typMsg.iModal = MsgBoxStyle.SystemModal
                 typMsg.szBaseMsg = "生年月日に実診療年月より未来の年月が入力されています。　"
             Case Else
                 Return COM_ERR

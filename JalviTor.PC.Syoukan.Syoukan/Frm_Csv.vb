@@ -342,7 +342,7 @@ Friend Class Frm_Csv
         'ファイル名の作成
         Dim loFile1 As String
         Dim loFile2 As String
-        Dim loFruteFile As String
+        Dim loTempFile As String
         Dim lowk As String
 
 
@@ -351,7 +351,7 @@ Friend Class Frm_Csv
         ' The temporary name is the fixed file name prefixed with a yyyyMMddHHmmss timestamp, so
         ' encryption writes to a fresh file and the final name is only taken by the move
         ' afterwards.
-        loFruteFile = loPath & "\" & Format(Now, "yyyyMMddHHmmss") & loFileNM       '/* 同じ暗号化ファイル名が存在する場合の処理用*/
+        loTempFile = loPath & "\" & Format(Now, "yyyyMMddHHmmss") & loFileNM       '/* 同じ暗号化ファイル名が存在する場合の処理用*/
 
 
         If JigyoInfo.Instance.JigyoKubun = JigyoInfo.Enum_JigyoKubun.K03重度心障 Then
@@ -370,15 +370,15 @@ Friend Class Frm_Csv
             '要件によって、暗号化方式を選択する
             If (JigyoInfo.Instance.JigyoKubun = JigyoInfo.Enum_JigyoKubun.K03重度心障) Then
                 'ハイブリッド暗号を使用する
-                HybridEncryption.EncryptFile_Hybrid(loFile1, loFruteFile)
+                HybridEncryption.EncryptFile_Hybrid(loFile1, loTempFile)
             Else
                 '従来の暗号化を使用する
-                EncryptFile(loFile1, loFruteFile, "<ENCRYPTION_PASSWORD>")
+                EncryptFile(loFile1, loTempFile, "<ENCRYPTION_PASSWORD>")
             End If
 
             ' File.Move throws if the target exists, which is why the target is checked for, or
             ' deleted after a Yes, before this move.
-            File.Move(loFruteFile, loFile2)
+            File.Move(loTempFile, loFile2)
         Else
 
             ' On No, the existing encrypted file is kept and nothing new is encrypted, but the
@@ -388,15 +388,15 @@ Friend Class Frm_Csv
                 '要件によって、暗号化方式を選択する
                 If (JigyoInfo.Instance.JigyoKubun = JigyoInfo.Enum_JigyoKubun.K03重度心障) Then
                     'ハイブリッド暗号を使用する
-                    HybridEncryption.EncryptFile_Hybrid(loFile1, loFruteFile)
+                    HybridEncryption.EncryptFile_Hybrid(loFile1, loTempFile)
                 Else
                     '従来の暗号化を使用する
-                    EncryptFile(loFile1, loFruteFile, "<ENCRYPTION_PASSWORD>")
+                    EncryptFile(loFile1, loTempFile, "<ENCRYPTION_PASSWORD>")
                 End If
 
                 '古い暗号化ファイルは新しいファイルができてから削除する
                 File.Delete(loFile2)
-                File.Move(loFruteFile, loFile2)
+                File.Move(loTempFile, loFile2)
             End If
         End If
 
@@ -728,13 +728,13 @@ Form_Load_Err:
         'ソルトを作成する
         Dim salt As Byte() = System.Text.Encoding.UTF8.GetBytes("saltは必ず8バイト以上")
         'Rfc2898DeriveBytesオブジェクトを作成する
-        Dim rbkdKey As Rfc2898DeriveBytes = New System.Security.Cryptography.Rfc2898DeriveBytes(password, salt)
+        Dim deriveBytes As Rfc2898DeriveBytes = New System.Security.Cryptography.Rfc2898DeriveBytes(password, salt)
         '反復処理回数を指定する デフォルトで1000回
-        rbkdKey.IterationCount = 1000
+        deriveBytes.IterationCount = 1000
         '秘密鍵を生成する
-        key = rbkdKey.GetBytes(keySize \ 8)
+        key = deriveBytes.GetBytes(keySize \ 8)
         'Initialization Vectorを生成する
-        iv = rbkdKey.GetBytes(blockSize \ 8)
+        iv = deriveBytes.GetBytes(blockSize \ 8)
     End Sub
 
     ''' <summary>

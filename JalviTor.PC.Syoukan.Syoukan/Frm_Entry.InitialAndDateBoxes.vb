@@ -65,14 +65,14 @@ Partial Friend Class Frm_Entry
         Dim rs As DAO.Recordset
 
         Dim wk種別 As Object
-        Dim fldTencd As String
+        Dim fldRequest As String
 
         rs = gbSess.OpenRecordset("SELECT * FROM T_設定", DAO.RecordsetTypeEnum.dbOpenSnapshot)
 
         ' An empty settings table leaves Txt_Request and Lbl_Mark unchanged.
         If Not rs.EOF Then
-            fldTencd = Trim(IIf(IsDBNull(rs.Fields("request").Value), "", rs.Fields("request").Value))
-            If Not IsDBNull(fldTencd) And fldTencd <> "" Then
+            fldRequest = Trim(IIf(IsDBNull(rs.Fields("request").Value), "", rs.Fields("request").Value))
+            If Not IsDBNull(fldRequest) And fldRequest <> "" Then
                 ' This is shown as era, year and month. The date check later appends "01日" and
                 ' parses it back, so the format must round-trip.
                 Txt_Request.Text = DateTimeToWarekiKanji(rs.Fields("request").Value, WarekiKanjiType.ggyyMM)

@@ -7,9 +7,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 Partial Friend Class Frm_Entry
     Inherits System.Windows.Forms.Form
 
-#Region "Windows フォーム デザイナによって生成されたコード "
-#End Region 
-
 	Private Sub Cbo_BD_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Cbo_BD.SelectedIndexChanged
 
 		If Trim(Cbo_BD.Text) <> "" Then
@@ -180,7 +177,7 @@ Partial Friend Class Frm_Entry
     Private Sub Cmd_Del_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Cmd_Del.Click
         '*** 削除ボタンクリック ***
 
-        On Error GoTo Label1
+        On Error GoTo Err_Handler
 
         Dim tmp As String
         Dim tmp_Eda As String
@@ -222,7 +219,7 @@ Partial Friend Class Frm_Entry
         tmp_Sql = tmp_Sql & " WHERE code      = '" & Replace(tmp_City, "'", "''") & "'" & vbCr
         tmp_Sql = tmp_Sql & "   AND recipient = '" & Replace(tmp_Recipient, "'", "''") & "'" & vbCr
         tmp_Sql = tmp_Sql & "   AND diagnosis = #" & tmp_Diagonosis & "#" & vbCr
-        ' A branch number that is not numeric makes CLng raise. That jumps to Label1, where the
+        ' A branch number that is not numeric makes CLng raise. That jumps to Err_Handler, where the
         ' transaction is rolled back.
         tmp_Sql = tmp_Sql & "   AND eda = " & CLng(tmp_Eda) & vbCr
 
@@ -247,7 +244,7 @@ Partial Friend Class Frm_Entry
         Txt_City.Focus()
         Exit Sub
 
-Label1:
+Err_Handler:
 
         ' Every error after BeginTrans ends here. The rollback undoes whatever part of the
         ' transaction already ran.
@@ -270,7 +267,7 @@ Label1:
 
     Private Sub Cmd_Reg_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Cmd_Reg.Click
         '*** 登録ボタンクリック ***
-        On Error GoTo Label1
+        On Error GoTo Err_Handler
 
         Dim tmpM As String
         Dim tmpY As String
@@ -410,7 +407,7 @@ Label1:
         make_msg = ""
         make_msg = make_msg & "登録が完了しました。" & Chr(13)
         MsgBox(make_msg, MsgBoxStyle.Information + MsgBoxStyle.OKOnly, "処理確認")
-        ' On success the recordsets are closed after the commit and the message; Label1 closes them on an error.
+        ' On success the recordsets are closed after the commit and the message; Err_Handler closes them on an error.
         Rs.Close()
         tSet.Close()
         Rs = Nothing
@@ -428,7 +425,7 @@ Label1:
         Txt_City.Focus()
         Exit Sub
 
-Label1:
+Err_Handler:
         If Rs IsNot Nothing Then Rs.Close()
         If tSet IsNot Nothing Then tSet.Close()
         wkSess.Rollback()

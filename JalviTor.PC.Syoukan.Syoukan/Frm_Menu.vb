@@ -883,8 +883,8 @@ losubFdChk_Err:
         Dim wkGengoName_S As String = ""
         Dim wkJituYM As String
         Dim wkJituGengoName As String = ""
-        Dim wkKaomonc As String
-        Dim wkKaomonc_S As String
+        Dim wkHouYM As String
+        Dim wkHouYM_S As String
         Dim wkSQL As String
         Dim wkRS As DAO.Recordset
         Dim wkHouZenMonth As Date
@@ -894,8 +894,8 @@ losubFdChk_Err:
 
         wkHouYMK = DateMethod.DateTimeToWarekiKanji(wkHouZenMonth, DateMethod.WarekiKanjiType.七桁)
 
-        ' wkKaomonc is the billing month. It is the latest service month allowed.
-        wkKaomonc = DateMethod.DateTimeToWarekiNumberString(wkHouZenMonth, DateMethod.WarekiNumberStringType.六桁全角無し元号数値月日)
+        ' wkHouYM is the billing month. It is the latest service month allowed.
+        wkHouYM = DateMethod.DateTimeToWarekiNumberString(wkHouZenMonth, DateMethod.WarekiNumberStringType.六桁全角無し元号数値月日)
 
         wkGengo = wkHouYMK.Substring(0, 2) & ""
         wkHikakuY = wkHouYMK.Substring(2, 2) & ""
@@ -922,7 +922,7 @@ losubFdChk_Err:
 
         wkHouYMK = DateMethod.DateTimeToWarekiKanji(wkHouZenMonth, DateMethod.WarekiKanjiType.七桁)
 
-        wkKaomonc_S = DateMethod.DateTimeToWarekiNumberString(wkHouZenMonth, DateMethod.WarekiNumberStringType.六桁全角無し元号数値月日)
+        wkHouYM_S = DateMethod.DateTimeToWarekiNumberString(wkHouZenMonth, DateMethod.WarekiNumberStringType.六桁全角無し元号数値月日)
 
         wkGengo_S = wkHouYMK.Substring(0, 2) & ""
         wkHikakuY_S = wkHouYMK.Substring(2, 2) & ""
@@ -971,7 +971,7 @@ losubFdChk_Err:
                     loRErrFlg = True
                     Call losubErrlog(2, "診療年月の年月不正", True)
                     Exit Sub
-                ElseIf DateMethod.WarekiNumberStringToDateTime(loString(2)) > DateMethod.WarekiNumberStringToDateTime(wkKaomonc) Then
+                ElseIf DateMethod.WarekiNumberStringToDateTime(loString(2)) > DateMethod.WarekiNumberStringToDateTime(wkHouYM) Then
                     loRErrFlg = True
                     Call losubErrlog(2, "診療年月が未来年月", True)
                     Exit Sub
@@ -979,7 +979,7 @@ losubFdChk_Err:
                     loWFlg = True
                     Call losubErrlog(2, String.Format("診療年月が{0}", JigyoInfo.Instance.診療年月チェック文字列全角年号なし), True)
                     Exit Sub
-                ElseIf loString(2) <> wkKaomonc_S Then
+                ElseIf loString(2) <> wkHouYM_S Then
                     loWFlg = True
                     Call losubErrlog(2, "診療年月が当月でない", True)
                 End If
@@ -1085,7 +1085,7 @@ losubFdChk_Err:
                     loRErrFlg = True
                     Call losubErrlog(2, "診療年月の年月不正")
                     Exit Sub
-                ElseIf DateMethod.WarekiNumberStringToDateTime(loString(4)) > DateMethod.WarekiNumberStringToDateTime(wkKaomonc) Then
+                ElseIf DateMethod.WarekiNumberStringToDateTime(loString(4)) > DateMethod.WarekiNumberStringToDateTime(wkHouYM) Then
                     loRErrFlg = True
                     Call losubErrlog(2, "診療年月が未来年月")
                 End If
@@ -1095,7 +1095,7 @@ losubFdChk_Err:
                     loWFlg = True
                     Call losubErrlog(2, String.Format("診療年月が{0}", JigyoInfo.Instance.診療年月チェック文字列半角年号なし))
                 End If
-                If loString(4) <> wkKaomonc_S Then
+                If loString(4) <> wkHouYM_S Then
                     loWFlg = True
                     Call losubErrlog(2, "診療年月が当月でない")
                 End If
@@ -1178,7 +1178,7 @@ losubFdChk_Err:
                 loWFlg = True
                 Call losubErrlog(2, "生年月日の年月不正")
                 Exit Sub
-            ElseIf DateMethod.WarekiNumberStringToDateTime(loString(9).Substring(0, 5)) > DateMethod.WarekiNumberStringToDateTime(wkKaomonc_S) Then
+            ElseIf DateMethod.WarekiNumberStringToDateTime(loString(9).Substring(0, 5)) > DateMethod.WarekiNumberStringToDateTime(wkHouYM_S) Then
                 loWFlg = True
                 Call losubErrlog(2, "生年月日が未来年月")
                 Exit Sub

@@ -25,10 +25,10 @@ Partial Friend Class Frm_SubEntry
     Private Sub Cmd_tuika_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Cmd_tuika.Click
 
         Dim no As Integer
-        Dim ydataset, ssdataset As Object
-        Dim i_dataset As Boolean
-        Dim RecordsetType As Object
-        Dim sRecordsetType As DAO.Recordset
+        Dim wkCode, wkBirthday As Object
+        Dim wkClick As Boolean
+        Dim rsSetting As Object
+        Dim rsKihon As DAO.Recordset
 
         Dim mainrs As DAO.Recordset
 
@@ -68,9 +68,9 @@ Partial Friend Class Frm_SubEntry
         sql &= " WHERE code      = '" & Replace(citycode, "'", "''") & "'" & vbCr
         sql &= "   AND recipient = '" & Replace(recipient, "'", "''") & "'" & vbCr
 
-        sRecordsetType = gbSess.OpenRecordset(sql, DAO.RecordsetTypeEnum.dbOpenSnapshot)
+        rsKihon = gbSess.OpenRecordset(sql, DAO.RecordsetTypeEnum.dbOpenSnapshot)
 
-        With sRecordsetType
+        With rsKihon
 
             If Not .EOF Then
                 ' A Null name is shown as an empty box.
@@ -80,10 +80,10 @@ Partial Friend Class Frm_SubEntry
                     ' The wareki number string holds one era digit, then two digits each for year,
                     ' month and day. Example: "4630115" gives era digit 4, year 63, month 01 and
                     ' day 15.
-                    ssdataset = DateTimeToWarekiNumberString(CDate(Trim(.Fields("birthday").Value)), WarekiNumberStringType.LongStyle)
+                    wkBirthday = DateTimeToWarekiNumberString(CDate(Trim(.Fields("birthday").Value)), WarekiNumberStringType.LongStyle)
                     ' The combo lists eras from the highest digit down, so digit 5 is item 0 and
                     ' digit 2 is item 3. Any other digit clears the selection.
-                    Select Case ssdataset.Substring(0, 1)
+                    Select Case wkBirthday.Substring(0, 1)
                         Case "5"
                             Frm_Entry.Cbo_BD.SelectedIndex = 0
                         Case "4"
@@ -96,22 +96,22 @@ Partial Friend Class Frm_SubEntry
                             Frm_Entry.Cbo_BD.SelectedIndex = -1
                     End Select
 
-                    Frm_Entry.Txt_BD_Y.Text = ssdataset.Substring(1, 2)
-                    Frm_Entry.Txt_BD_M.Text = ssdataset.Substring(3, 2)
-                    Frm_Entry.Txt_BD_D.Text = ssdataset.Substring(5, 2)
+                    Frm_Entry.Txt_BD_Y.Text = wkBirthday.Substring(1, 2)
+                    Frm_Entry.Txt_BD_M.Text = wkBirthday.Substring(3, 2)
+                    Frm_Entry.Txt_BD_D.Text = wkBirthday.Substring(5, 2)
                 Else
                     Frm_Entry.Txt_BD_Y.Text = ""
                     Frm_Entry.Txt_BD_M.Text = ""
                     Frm_Entry.Txt_BD_D.Text = ""
                 End If
 
-                ydataset = Trim(IIf(IsDBNull(.Fields("n_insurance").Value), "", .Fields("n_insurance").Value))
+                wkCode = Trim(IIf(IsDBNull(.Fields("n_insurance").Value), "", .Fields("n_insurance").Value))
 
 
                 ' Only the first item whose ItemData matches is selected. If nothing matches, or
                 ' the value is Null or blank, the combo keeps its previous selection.
                 For no = 0 To Frm_Entry.Cbo_Insurance.Items.Count - 1
-                    If ydataset <> "" AndAlso VB6.GetItemData(Frm_Entry.Cbo_Insurance, no) = ydataset Then
+                    If wkCode <> "" AndAlso VB6.GetItemData(Frm_Entry.Cbo_Insurance, no) = wkCode Then
                         Frm_Entry.Cbo_Insurance.SelectedIndex = no
                         Exit For
                     End If
@@ -126,25 +126,25 @@ Partial Friend Class Frm_SubEntry
 
             End If
         End With
-        sRecordsetType.Close()
+        rsKihon.Close()
 
         ' A new branch starts with empty amounts. Only the master and default data are prefilled.
         Frm_Entry.Txt_Total.Text = ""
         Frm_Entry.Txt_Payment.Text = ""
 
         ' Only the first row of T_設定 is read as the default settings.
-        RecordsetType = gbSess.OpenRecordset("SELECT * FROM T_設定", DAO.RecordsetTypeEnum.dbOpenSnapshot)
+        rsSetting = gbSess.OpenRecordset("SELECT * FROM T_設定", DAO.RecordsetTypeEnum.dbOpenSnapshot)
 
-        With RecordsetType
+        With rsSetting
             If .eof = False Then
 
                 ' This runs after the T_基本 values are set, so whenever T_設定 has a row, its
                 ' insurance replaces the master's n_insurance choice. A blank setting selects item
                 ' 0.
-                ydataset = Trim(IIf(IsDBNull(.Fields("insurance").Value), "", .Fields("insurance").Value))
-                If ydataset <> "" Then
+                wkCode = Trim(IIf(IsDBNull(.Fields("insurance").Value), "", .Fields("insurance").Value))
+                If wkCode <> "" Then
                     For no = 0 To Frm_Entry.Cbo_Insurance.Items.Count - 1
-                        If VB6.GetItemData(Frm_Entry.Cbo_Insurance, no) = ydataset Then
+                        If VB6.GetItemData(Frm_Entry.Cbo_Insurance, no) = wkCode Then
                             Frm_Entry.Cbo_Insurance.SelectedIndex = no
                             Exit For
                         End If
@@ -155,10 +155,10 @@ Partial Friend Class Frm_SubEntry
 
                 ' A blank hospitalization default selects item 0. A value that matches no item
                 ' leaves the selection unchanged.
-                ydataset = Trim(IIf(IsDBNull(.Fields("hospitalization").Value), "", .Fields("hospitalization").Value))
-                If ydataset <> "" Then
+                wkCode = Trim(IIf(IsDBNull(.Fields("hospitalization").Value), "", .Fields("hospitalization").Value))
+                If wkCode <> "" Then
                     For no = 0 To Frm_Entry.Cbo_Hospitalization.Items.Count - 1
-                        If VB6.GetItemData(Frm_Entry.Cbo_Hospitalization, no) = ydataset Then
+                        If VB6.GetItemData(Frm_Entry.Cbo_Hospitalization, no) = wkCode Then
                             Frm_Entry.Cbo_Hospitalization.SelectedIndex = no
                             Exit For
                         End If
@@ -171,7 +171,7 @@ Partial Friend Class Frm_SubEntry
                 Frm_Entry.Lst_Treatment.Visible = False
 
                 If Frm_Entry.Txt_Treatment.Text <> "" Then
-                    If i_dataset = False Then Frm_Entry.Lbl_TreatmentName.Text = Mid(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), InStr(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), ":") + 1)
+                    If wkClick = False Then Frm_Entry.Lbl_TreatmentName.Text = Mid(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), InStr(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), ":") + 1)
                 End If
 
                 ' A treatment code is not kept without a name beside it.
@@ -182,8 +182,8 @@ Partial Friend Class Frm_SubEntry
             End If
         End With
 
-        RecordsetType.Close()
-        RecordsetType = Nothing
+        rsSetting.Close()
+        rsSetting = Nothing
 
         ' After closing, focus moves to the total box so the amount for the new branch can be
         ' typed in.
@@ -289,10 +289,10 @@ Partial Friend Class Frm_SubEntry
             Exit Sub
         End If
 
-        Dim ydataset, i, ssdataset As Object
-        Dim i_dataset As Boolean
-        Dim sRecordsetType As Object
-        Dim RecordsetType As DAO.Recordset
+        Dim wkCode, i, wkBirthday As Object
+        Dim wkClick As Boolean
+        Dim rsKihon As Object
+        Dim rsData As DAO.Recordset
 
         Dim select_sql As String
 
@@ -324,17 +324,17 @@ Partial Friend Class Frm_SubEntry
         select_sql &= "   AND recipient = '" & Replace(recipient, "'", "''") & "'" & vbCr
 
 
-        sRecordsetType = gbSess.OpenRecordset(select_sql, DAO.RecordsetTypeEnum.dbOpenSnapshot)
+        rsKihon = gbSess.OpenRecordset(select_sql, DAO.RecordsetTypeEnum.dbOpenSnapshot)
 
-        With sRecordsetType
+        With rsKihon
 
             If .eof = False Then
                 Frm_Entry.Txt_Eda.Text = eda
                 Frm_Entry.Txt_Name.Text = IIf(IsDBNull(.Fields("name").Value), "", .Fields("name").Value)
                 '生年月日
                 If Not IsDBNull(.Fields("birthday").Value) Or .Fields("birthday").Value.ToString <> "" Then
-                    ssdataset = DateTimeToWarekiNumberString(CDate(Trim(.Fields("birthday").Value)), WarekiNumberStringType.LongStyle)
-                    Select Case ssdataset.Substring(0, 1)
+                    wkBirthday = DateTimeToWarekiNumberString(CDate(Trim(.Fields("birthday").Value)), WarekiNumberStringType.LongStyle)
+                    Select Case wkBirthday.Substring(0, 1)
                         Case "5"
                             Frm_Entry.Cbo_BD.SelectedIndex = 0
                         Case "4"
@@ -347,9 +347,9 @@ Partial Friend Class Frm_SubEntry
                             Frm_Entry.Cbo_BD.SelectedIndex = -1
                     End Select
 
-                    Frm_Entry.Txt_BD_Y.Text = ssdataset.Substring(1, 2)
-                    Frm_Entry.Txt_BD_M.Text = ssdataset.Substring(3, 2)
-                    Frm_Entry.Txt_BD_D.Text = ssdataset.Substring(5, 2)
+                    Frm_Entry.Txt_BD_Y.Text = wkBirthday.Substring(1, 2)
+                    Frm_Entry.Txt_BD_M.Text = wkBirthday.Substring(3, 2)
+                    Frm_Entry.Txt_BD_D.Text = wkBirthday.Substring(5, 2)
                 Else
                     Frm_Entry.Txt_BD_Y.Text = ""
                     Frm_Entry.Txt_BD_M.Text = ""
@@ -359,7 +359,7 @@ Partial Friend Class Frm_SubEntry
 
             End If
         End With
-        sRecordsetType.Close()
+        rsKihon.Close()
 
         select_sql = ""
         select_sql &= "SELECT * " & vbCr
@@ -371,9 +371,9 @@ Partial Friend Class Frm_SubEntry
         ' eda is inserted without quotes, so the eda column is compared as a number.
         select_sql &= "   AND eda = " & eda & vbCr
 
-        RecordsetType = gbSess.OpenRecordset(select_sql, DAO.RecordsetTypeEnum.dbOpenSnapshot)
+        rsData = gbSess.OpenRecordset(select_sql, DAO.RecordsetTypeEnum.dbOpenSnapshot)
 
-        With RecordsetType
+        With rsData
 
             ' If no stored record matches, the amounts are cleared instead of keeping the previous
             ' branch's values, and the other fields keep the recipient's.
@@ -387,9 +387,9 @@ Partial Friend Class Frm_SubEntry
 
             ' The other fields are loaded only from a stored record.
             If Not .EOF Then
-                ydataset = Trim(.Fields("insurance").Value)
+                wkCode = Trim(.Fields("insurance").Value)
                 For i = 0 To Frm_Entry.Cbo_Insurance.Items.Count - 1
-                    If VB6.GetItemData(Frm_Entry.Cbo_Insurance, i) = ydataset Then
+                    If VB6.GetItemData(Frm_Entry.Cbo_Insurance, i) = wkCode Then
                         Frm_Entry.Cbo_Insurance.SelectedIndex = i
                         Exit For
                     End If
@@ -397,9 +397,9 @@ Partial Friend Class Frm_SubEntry
 
                 Frm_Entry.Txt_InsuranceNo.Text = IIf(IsDBNull(.Fields("insurance_no").Value), "", .Fields("insurance_no").Value)
 
-                ydataset = Trim(.Fields("hospitalization").Value)
+                wkCode = Trim(.Fields("hospitalization").Value)
                 For i = 0 To Frm_Entry.Cbo_Hospitalization.Items.Count - 1
-                    If VB6.GetItemData(Frm_Entry.Cbo_Hospitalization, i) = ydataset Then
+                    If VB6.GetItemData(Frm_Entry.Cbo_Hospitalization, i) = wkCode Then
                         Frm_Entry.Cbo_Hospitalization.SelectedIndex = i
                         Exit For
                     End If
@@ -415,7 +415,7 @@ Partial Friend Class Frm_SubEntry
                 Frm_Entry.Txt_Treatment.Text = IIf(IsDBNull(.Fields("treatment").Value), "", .Fields("treatment").Value)
                 Frm_Entry.Lst_Treatment.Visible = False
                 If Frm_Entry.Txt_Treatment.Text <> "" Then
-                    If i_dataset = False Then Frm_Entry.Lbl_TreatmentName.Text = Mid(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), InStr(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), ":") + 1)
+                    If wkClick = False Then Frm_Entry.Lbl_TreatmentName.Text = Mid(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), InStr(VB6.GetItemString(Frm_Entry.Lst_Treatment, 0), ":") + 1)
                 End If
                 If Frm_Entry.Lbl_TreatmentName.Text = "" Then
                     Frm_Entry.Txt_Treatment.Text = ""
@@ -424,8 +424,8 @@ Partial Friend Class Frm_SubEntry
 
         End With
 
-        RecordsetType.Close()
-        RecordsetType = Nothing
+        rsData.Close()
+        rsData = Nothing
 
         ' This marks the main form as editing an existing branch and enables deletion of that
         ' branch.

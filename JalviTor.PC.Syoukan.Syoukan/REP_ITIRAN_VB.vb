@@ -162,12 +162,12 @@ Public Class REP_ITIRAN_VB
 
         ' Joins the first character of the alphabet era form to the kanji era form without its
         ' first two characters.
-        Dim tmp1 = DateTimeToWarekiAlphabet(CDate(gbRequest), WarekiAlphabetType.Type1, WarekiAlphabetFillType.Normal).Substring(0, 1)
-        _ReportInfo.請求年月 = tmp1 & DateTimeToWarekiKanji(CDate(gbRequest), WarekiKanjiType.Type2).Substring(2)
+        Dim 請求元号 = DateTimeToWarekiAlphabet(CDate(gbRequest), WarekiAlphabetType.Type1, WarekiAlphabetFillType.Normal).Substring(0, 1)
+        _ReportInfo.請求年月 = 請求元号 & DateTimeToWarekiKanji(CDate(gbRequest), WarekiKanjiType.Type2).Substring(2)
 
         Dim prtdate = Now()
-        Dim tmp3 = DateTimeToWarekiAlphabet(prtdate, WarekiAlphabetType.Type1, WarekiAlphabetFillType.Normal).Substring(0, 1)
-        _ReportInfo.印刷年月日 = tmp3 & DateTimeToWarekiKanji(prtdate, WarekiKanjiType.Type3).Substring(2)
+        Dim 印刷元号 = DateTimeToWarekiAlphabet(prtdate, WarekiAlphabetType.Type1, WarekiAlphabetFillType.Normal).Substring(0, 1)
+        _ReportInfo.印刷年月日 = 印刷元号 & DateTimeToWarekiKanji(prtdate, WarekiKanjiType.Type3).Substring(2)
 
         _ReportInfo.ページ番号 = 1
         _ReportInfo.総件数 = 0

@@ -55,8 +55,9 @@ Partial Friend Class Frm_Entry
                 MsgBox(Msg, MsgBoxStyle.Exclamation, "処理確認")
                 Txt_Diagonosis_Y.Focus()
                 Cancel = True
-                ' Once loDay is set, the checks above are skipped on every later Validating, and
-                ' Txt_Recipient_Leave will not unlock. This handler never clears it.
+                ' Once loDay is set, the checks above are skipped on later Validating until a KeyUp
+                ' other than Enter clears it, and Txt_Recipient_Leave will not unlock. This handler
+                ' never clears it.
                 loDay = True
                 GoTo EventExitSub
             Else

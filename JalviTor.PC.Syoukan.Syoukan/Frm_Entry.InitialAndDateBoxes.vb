@@ -12,14 +12,15 @@ Partial Friend Class Frm_Entry
 
     ''' <summary>
     ''' Resets every field to a new-entry state, loads the billing month and total-label wording
-    ''' from T_設定, then locks all fields. Returns True only if both lock steps succeed.
+    ''' from T_設定, then unlocks the key fields and disables the entry fields. Returns True only if
+    ''' both steps succeed.
     ''' </summary>
     Private Function lofncInitial() As Boolean
 
         'ROMSに処理負荷をかけないために初期起動は移動以外は詳細表示しない
         lofncInitial = False
 
-        ' This stays True if either lock step fails, because it is cleared only on the success
+        ' This stays True if either step fails, because it is cleared only on the success
         ' path.
         loOnInitial = True
 

@@ -18,7 +18,7 @@ Friend Class Frm_Est
     ''' </summary>
     Dim loClick As Boolean 'クリック用変数
     ''' <summary>
-    ''' True while the form loads, so the TextChanged handlers do nothing.
+    ''' True while the form loads, so the TextChanged handlers do not move focus.
     ''' </summary>
     Dim loFormLoad As Boolean 'ロード処理用変数
     ''' <summary>

@@ -736,8 +736,8 @@ Friend Class Frm_Menu
                     wkKugiri = 0
                     loGyoCnt = 0
                     ' Each pass cuts the text before the first comma, with an empty text when the
-                    ' comma comes first. For example, "1,a,b,c,d,e" fills slots 0, 2, 3, 4, 5 and
-                    ' 6 with "1", "a", "b", "c", "d" and "e". The header must have exactly six
+                    ' comma comes first. For example, "1,a,b,c,3,e" fills slots 0, 2, 3, 4, 5 and
+                    ' 6 with "1", "a", "b", "c", "3" and "e". The header must have exactly six
                     ' fields.
                     Do
                         wkParam = ","
